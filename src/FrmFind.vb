@@ -136,7 +136,7 @@ Public Class frmFind
         Do
             If pos < cacheAddrLow Or cacheAddrHigh <= pos Then
                 '対象がキャッシュ内に無い場合、Readする
-                Using fs As FileStream = File.OpenRead(aokset.get_bookitem_filename(nBook))
+                Using fs As FileStream = File.OpenRead(aokset.bookitem_filename(nBook))
                     dataAddrEnd = fs.Length
                     ' With cacheCenter at 0 the window starts at pos. For example, pos 20000
                     ' caches bytes 20000 up to 36383.

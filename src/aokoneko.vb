@@ -77,7 +77,7 @@ Module aokoneko
                 selbook = -1
                 For ix = 0 To settings.GetBookitemCount - 1
                     ' Paths are compared ignoring case, and the first matching entry is selected.
-                    If settings.get_bookitem_filename(ix).ToLower = bookfile.ToLower Then
+                    If settings.bookitem_filename(ix).ToLower = bookfile.ToLower Then
                         selbook = ix
                         Exit For
                     End If

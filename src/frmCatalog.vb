@@ -113,21 +113,21 @@ Public Class frmCatalog
             For m = 0 To aokset.GetBookitemCount - 1
                 bookitem = New OwnerDrawnListBox.bookItem
                 bookitem.strBookName = aokset(m)
-                bookitem.strBookFileName = aokset.get_bookitem_filename(m)
+                bookitem.strBookFileName = aokset.bookitem_filename(m)
                 ' The script label is set only for .koneko files, matched without regard to case.
                 If bookitem.strBookFileName.ToLower.EndsWith(".koneko") Then
                     bookitem.strScript = "koneko script "
                 End If
                 ' A last-read date of 1900/01/01 marks a book as unread. New entries are added
                 ' with that date.
-                If aokset.get_bookitem_lastread(m).ToString("yyyy/MM/dd") = "1900/01/01" Then
+                If aokset.bookitem_lastread(m).ToString("yyyy/MM/dd") = "1900/01/01" Then
                     bookitem.strLastRead = strLastReadTitle & "未読"
                 Else
                     ' Compact mode uses a two-digit year and shorter English labels to save width.
                     If aokset.Screen.bListCompact = False Then
-                        bookitem.strLastRead = strLastReadTitle & aokset.get_bookitem_lastread(m).ToString("yyyy/MM/dd")
+                        bookitem.strLastRead = strLastReadTitle & aokset.bookitem_lastread(m).ToString("yyyy/MM/dd")
                     Else
-                        bookitem.strLastRead = strLastReadTitle & aokset.get_bookitem_lastread(m).ToString("yy/MM/dd")
+                        bookitem.strLastRead = strLastReadTitle & aokset.bookitem_lastread(m).ToString("yy/MM/dd")
                     End If
                 End If
 
@@ -135,14 +135,14 @@ Public Class frmCatalog
                 ' keeps only its date text and is still added.
                 Try
                     If aokset.Screen.bListShowAutoPos Or aokset.Screen.bListShowFileSize Then
-                        With New IO.FileInfo(aokset.get_bookitem_filename(m))
+                        With New IO.FileInfo(aokset.bookitem_filename(m))
                             If aokset.Screen.bListShowAutoPos Then
                                 ' Progress is the auto bookmark as a percentage of the file
                                 ' length, truncated. For example, a bookmark of 51200 in a
                                 ' 204800-byte file shows 25%.
                                 bookitem.strLastRead = _
                                     bookitem.strLastRead & " / " & strScriptMark & _
-                                    Fix(((aokset.get_bookitem_bookmarkauto(m) * 100) / .Length)) & "%"
+                                    Fix(((aokset.bookitem_bookmarkauto(m) * 100) / .Length)) & "%"
                             End If
                             If aokset.Screen.bListShowFileSize Then
                                 ' Size is shown in whole kilobytes. For example, 1536000 bytes
@@ -361,7 +361,7 @@ Public Class frmCatalog
                     ' entries added earlier in this same loop, so duplicates inside one selection
                     ' are also skipped.
                     For m = 0 To aokset.GetBookitemCount - 1
-                        If aokset.get_bookitem_filename(m).ToLower = strFile.ToLower Then
+                        If aokset.bookitem_filename(m).ToLower = strFile.ToLower Then
                             bEqualList = True
                             Exit For
                         End If
@@ -434,7 +434,7 @@ Public Class frmCatalog
                         MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
                     If dr = Windows.Forms.DialogResult.Yes Then
                         Try
-                            IO.File.Delete(aokset.get_bookitem_filename(odlbBook.SelectedIndex))
+                            IO.File.Delete(aokset.bookitem_filename(odlbBook.SelectedIndex))
                         Catch ex As Exception
                             MessageBox.Show("ファイルの削除ができませんでした。", "操作の失敗", _
                             MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
@@ -462,15 +462,15 @@ Public Class frmCatalog
 
         ns = odlbBook.SelectedIndex
         If 0 <= ns And 0 < odlbBook.Items.Count Then
-            If IO.File.Exists(aokset.get_bookitem_filename(ns)) = False Then
-                MessageBox.Show("""" & aokset.get_bookitem_filename(ns) & """" & vbNewLine _
+            If IO.File.Exists(aokset.bookitem_filename(ns)) = False Then
+                MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine _
                     & "指定したファイルが存在しません。", "読み込みエラー", _
                     MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 Exit Sub
             End If
 
             Dim FormView As New frmView
-            CodeDic = FormView.CheckCode(aokset.get_bookitem_filename(ns))
+            CodeDic = FormView.CheckCode(aokset.bookitem_filename(ns))
             ' A detection result of Nothing is let through. Code page 51932 and the three Unicode
             ' encodings are refused, and every other detected encoding is opened.
             If CodeDic IsNot Nothing Then
@@ -478,7 +478,7 @@ Public Class frmCatalog
                         CodeDic.Equals(System.Text.Encoding.UTF7) Or _
                         CodeDic.Equals(System.Text.Encoding.UTF8) Or _
                         CodeDic.Equals(System.Text.Encoding.Unicode) Then
-                    MessageBox.Show("""" & aokset.get_bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
+                    MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
                         & "指定したファイルの形式がSHIFT-JIS形式ではありません。", "読み込みエラー", _
                         MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                     FormView.Dispose()
@@ -490,8 +490,8 @@ Public Class frmCatalog
             FormView.SetSettingsObject(aokset)
             FormView.nBook = ns
             ' Resuming starts from the book's auto bookmark.
-            FormView.posBookMark = aokset.get_bookitem_bookmarkauto(ns)
-            FormView.bPageStartIndented = aokset.get_bookitem_pageStartIndented(ns)
+            FormView.posBookMark = aokset.bookitem_bookmarkauto(ns)
+            FormView.bPageStartIndented = aokset.bookitem_pageStartIndented(ns)
             FormView.ShowDialog()
             FormView.Dispose()
             ' Saves after the viewer closes and then rebuilds the list, so the new last-read date
@@ -548,17 +548,17 @@ Public Class frmCatalog
                 MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit Sub
         End If
         If 0 <= ns And ns < odlbBook.Items.Count Then
-            If IO.File.Exists(aokset.get_bookitem_filename(ns)) = False Then
-                MessageBox.Show("""" & aokset.get_bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
+            If IO.File.Exists(aokset.bookitem_filename(ns)) = False Then
+                MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
                     & "指定したファイルが存在しません。", "読み込みエラー", _
                     MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 Exit Sub
             End If
 
-            Using fsFile As IO.FileStream = IO.File.OpenRead(aokset.get_bookitem_filename(ns))
+            Using fsFile As IO.FileStream = IO.File.OpenRead(aokset.bookitem_filename(ns))
                 ' An empty script file is refused before it is analyzed.
                 If fsFile.Length = 0 Then
-                    MessageBox.Show("""" & aokset.get_bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
+                    MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
                         & "指定したファイルは空です。", "読み込みエラー", _
                         MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                     Exit Sub
@@ -638,16 +638,16 @@ Public Class frmCatalog
         ns = odlbBook.SelectedIndex
 
         If 0 <= ns And 0 < odlbBook.Items.Count Then
-            If IO.File.Exists(aokset.get_bookitem_filename(ns)) = False Then
-                MessageBox.Show("""" & aokset.get_bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
+            If IO.File.Exists(aokset.bookitem_filename(ns)) = False Then
+                MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
                     & "指定したファイルが存在しません。", "読み込みエラー", _
                     MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 Exit Sub
             End If
 
-            Using fsFile As IO.FileStream = IO.File.OpenRead(aokset.get_bookitem_filename(ns))
+            Using fsFile As IO.FileStream = IO.File.OpenRead(aokset.bookitem_filename(ns))
                 If fsFile.Length = 0 Then
-                    MessageBox.Show("""" & aokset.get_bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
+                    MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
                         & "指定したファイルは空です。", "読み込みエラー", _
                         MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                     Exit Sub
@@ -658,8 +658,8 @@ Public Class frmCatalog
             Try
                 ' A CheckCode result of Nothing throws on Equals and is caught. The encoding check
                 ' is then skipped and the book still opens.
-                If FormView.CheckCode(aokset.get_bookitem_filename(ns)).Equals(System.Text.Encoding.GetEncoding(932)) = False Then
-                    MessageBox.Show("""" & aokset.get_bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
+                If FormView.CheckCode(aokset.bookitem_filename(ns)).Equals(System.Text.Encoding.GetEncoding(932)) = False Then
+                    MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
                         & "指定したファイルはSHIFT-JIS形式ではありません。", "読み込みエラー", _
                         MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                     FormView.Dispose()
@@ -685,8 +685,8 @@ Public Class frmCatalog
 
         ns = odlbBook.SelectedIndex
         If 0 <= ns And 0 < odlbBook.Items.Count Then
-            If IO.File.Exists(aokset.get_bookitem_filename(ns)) = False Then
-                MessageBox.Show("""" & aokset.get_bookitem_filename(ns) & """" & vbNewLine _
+            If IO.File.Exists(aokset.bookitem_filename(ns)) = False Then
+                MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine _
                     & "指定したファイルが存在しません。", "読み込みエラー", _
                     MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 Exit Sub
@@ -694,8 +694,8 @@ Public Class frmCatalog
 
             Dim FormView As New frmView
             ' This path has no Try, so an exception from CheckCode here leaves the handler.
-            If FormView.CheckCode(aokset.get_bookitem_filename(ns)).Equals(System.Text.Encoding.GetEncoding(932)) = False Then
-                MessageBox.Show("""" & aokset.get_bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
+            If FormView.CheckCode(aokset.bookitem_filename(ns)).Equals(System.Text.Encoding.GetEncoding(932)) = False Then
+                MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
                     & "指定したファイルはSHIFT-JIS形式ではありません。", "読み込みエラー", _
                     MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 FormView.Dispose()
@@ -706,9 +706,9 @@ Public Class frmCatalog
             FormView.SetSettingsObject(aokset)
             FormView.nBook = ns
             ' Bookmark menu items 1 to 3 map to slots 0 to 2 of the book's bookmark list.
-            If sender Is mnuSk_open_bookmark1 Then FormView.posBookMark = aokset.get_bookitem_bookmarklist(ns, 0)
-            If sender Is mnuSk_open_bookmark2 Then FormView.posBookMark = aokset.get_bookitem_bookmarklist(ns, 1)
-            If sender Is mnuSk_open_bookmark3 Then FormView.posBookMark = aokset.get_bookitem_bookmarklist(ns, 2)
+            If sender Is mnuSk_open_bookmark1 Then FormView.posBookMark = aokset.bookitem_bookmarklist(ns, 0)
+            If sender Is mnuSk_open_bookmark2 Then FormView.posBookMark = aokset.bookitem_bookmarklist(ns, 1)
+            If sender Is mnuSk_open_bookmark3 Then FormView.posBookMark = aokset.bookitem_bookmarklist(ns, 2)
             FormView.ShowDialog()
             FormView.Dispose()
             aokset.Save(profset.prof.nActiveProfile)
@@ -780,9 +780,9 @@ Public Class frmCatalog
                 mnuSk_open_execscript.Enabled = False
 
                 ' A slot value of -1 means the bookmark is empty, so its menu item stays disabled.
-                If aokset.get_bookitem_bookmarklist(ns, 0) <> -1 Then mnuSk_open_bookmark1.Enabled = True
-                If aokset.get_bookitem_bookmarklist(ns, 1) <> -1 Then mnuSk_open_bookmark2.Enabled = True
-                If aokset.get_bookitem_bookmarklist(ns, 2) <> -1 Then mnuSk_open_bookmark3.Enabled = True
+                If aokset.bookitem_bookmarklist(ns, 0) <> -1 Then mnuSk_open_bookmark1.Enabled = True
+                If aokset.bookitem_bookmarklist(ns, 1) <> -1 Then mnuSk_open_bookmark2.Enabled = True
+                If aokset.bookitem_bookmarklist(ns, 2) <> -1 Then mnuSk_open_bookmark3.Enabled = True
             End If
         End If
     End Sub

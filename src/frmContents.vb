@@ -301,6 +301,14 @@ Public Class frmContents
 
     '=============================
     '
+    Private Sub pic_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        _bDragging = True
+        _mouseDownPos = MousePosition
+        _mouseDownScroll = tabctl.TabPages(tabctl.SelectedIndex).AutoScrollPosition
+    End Sub
+
+    '=============================
+    '
     Private Sub pic_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pic.MouseMove
         If _bDragging Then
             Dim p As Point

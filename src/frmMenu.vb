@@ -27,13 +27,13 @@ Public Class frmMenu
         mnuCx_page_jump3.Enabled = False
 
         ' -1 means the bookmark slot is empty. Indices 0 to 2 map to jump1 to jump3.
-        If aokset.get_bookitem_bookmarklist(nBook, 0) <> -1 Then
+        If aokset.bookitem_bookmarklist(nBook, 0) <> -1 Then
             mnuCx_page_jump1.Enabled = True
         End If
-        If aokset.get_bookitem_bookmarklist(nBook, 1) <> -1 Then
+        If aokset.bookitem_bookmarklist(nBook, 1) <> -1 Then
             mnuCx_page_jump2.Enabled = True
         End If
-        If aokset.get_bookitem_bookmarklist(nBook, 2) <> -1 Then
+        If aokset.bookitem_bookmarklist(nBook, 2) <> -1 Then
             mnuCx_page_jump3.Enabled = True
         End If
 

@@ -4,7 +4,7 @@ Public Class frmRename
     Public nBook As Long
 
     Private Sub FormInit()
-        txtName.Text = aokset.bookitem(nBook)
+        txtName.Text = aokset(nBook)
         txtPath.Text = aokset.bookitem_filename(nBook)
         txt1st.Text = ""
         txt2nd.Text = ""
@@ -38,7 +38,7 @@ Public Class frmRename
     Private Sub mnuRen_ok_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRen_ok.Click
         ' Accepts 1 to 99 characters; anything else leaves the form open with no message.
         If txtName.Text.Length > 0 And txtName.Text.Length < 100 Then
-            aokset.bookitem(nBook) = txtName.Text
+            aokset(nBook) = txtName.Text
             Me.Close()
         End If
     End Sub

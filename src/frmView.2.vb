@@ -99,6 +99,19 @@ Partial Public Class frmView
     End Structure
     Public Delegate Function EnumerateWindowsCallback(ByVal hWnd As IntPtr, ByVal lParam As Integer) As Integer
 
+    Public Declare Function GetSystemMemoryDivision Lib "coredll.dll" (ByRef lpdwStorePages As UInteger, ByRef lpdwRamPages As UInteger, ByRef lpdwPageSize As UInteger) As Integer
+    Public Declare Sub GlobalMemoryStatus Lib "coredll.dll" (ByRef lpBuffer As MEMORYSTATUS)
+    Public Declare Function SetWindowLong Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As IntPtr) As IntPtr
+    Public Declare Function CallWindowProc Lib "coredll.dll" (ByVal lpPrevWndFunc As IntPtr, ByVal hWnd As IntPtr, ByVal Msg As UInt32, ByVal wParam As UInt32, ByVal lParam As UInt32) As Integer
+    Public Declare Function EnumWindows Lib "coredll.dll" (ByVal lpEnumFunc As EnumerateWindowsCallback, ByVal lParam As IntPtr) As Integer
+    Public Declare Function LocalAlloc Lib "coredll.dll" (ByVal uFlags As Integer, ByVal uBytes As Integer) As IntPtr
+    Public Declare Function LocalFree Lib "coredll.dll" (ByVal hMem As IntPtr) As IntPtr
+    Public Declare Function GetClassName Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal lpClassName As IntPtr, ByVal nMaxCount As Integer) As Integer
+    Public Declare Function GetWindow Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal uCmd As Integer) As Integer
+    Public Declare Function SetWindowPos Lib "coredll.dll" (ByVal hWnd As IntPtr, ByVal hWndInsertAfter As Integer, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal uFlags As Integer) As Integer
+    Public Declare Function GetTextMetrics Lib "coredll.dll" (ByVal hDC As IntPtr, ByRef lptm As TEXTMETRIC) As Integer
+    Public Declare Function SHFullScreen Lib "aygshell.dll" (ByVal hWnd As IntPtr, ByVal dwState As Integer) As Integer
+
     Private tagRubySeparate As Char
     Private tagRubyStart As Char
     Private tagRubyEnd As Char
@@ -651,9 +664,9 @@ Partial Public Class frmView
     ''' function pointer.
     ''' </summary>
     Public m_delegate As WindowProcCallback
-    Public WM_DESTROY
-    Public WM_MOUSEWHEEL
-    Public GWL_WNDPROC
+    Public WM_DESTROY = &H2
+    Public WM_MOUSEWHEEL = &H20A
+    Public GWL_WNDPROC = -4
 
     ''' <summary>
     ''' Stores the previous window procedure in m_wndprocReal. Every message is passed on to it, and

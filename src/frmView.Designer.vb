@@ -33,6 +33,13 @@ Partial Class frmView
     Friend WithEvents mnuCx_font_gyo As System.Windows.Forms.MenuItem
     Friend WithEvents mnuCx_font_rubygyo As System.Windows.Forms.MenuItem
     Friend WithEvents MenuItem2 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuCx_find As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuCx_text As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuCx_font_moji As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuCx_font_margin As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem1 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem4 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem7 As System.Windows.Forms.MenuItem
 
     '注意: 以下のプロシージャは Windows フォーム デザイナで必要です。
     'Windows フォーム デザイナを使用して変更できます。  

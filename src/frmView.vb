@@ -262,19 +262,19 @@ Partial Public Class frmView
             Case 24
                 ' A jump happens only when the slot holds a position other than -1. Setting a mark
                 ' has no such check.
-                If aokset.get_bookitem_bookmarklist(nBook, 0) <> -1 Then mnuCx_page_Click(Me.mnuCx_page_jump1, Nothing)
+                If aokset.bookitem_bookmarklist(nBook, 0) <> -1 Then mnuCx_page_Click(Me.mnuCx_page_jump1, Nothing)
 
             Case 25
                 mnuCx_page_Click(Me.mnuCx_page_mark1, Nothing)
 
             Case 26
-                If aokset.get_bookitem_bookmarklist(nBook, 1) <> -1 Then mnuCx_page_Click(Me.mnuCx_page_jump2, Nothing)
+                If aokset.bookitem_bookmarklist(nBook, 1) <> -1 Then mnuCx_page_Click(Me.mnuCx_page_jump2, Nothing)
 
             Case 27
                 mnuCx_page_Click(Me.mnuCx_page_mark2, Nothing)
 
             Case 28
-                If aokset.get_bookitem_bookmarklist(nBook, 2) <> -1 Then mnuCx_page_Click(Me.mnuCx_page_jump3, Nothing)
+                If aokset.bookitem_bookmarklist(nBook, 2) <> -1 Then mnuCx_page_Click(Me.mnuCx_page_jump3, Nothing)
 
             Case 29
                 mnuCx_page_Click(Me.mnuCx_page_mark3, Nothing)
@@ -362,9 +362,9 @@ Partial Public Class frmView
         ' closing store the position. Only the block position and its indentation are stored. The
         ' line offset inside the block is not stored, and Load restores only posBookMark.
         If bNoSaveClose = False Then
-            aokset.set_bookitem_bookmarkauto(nBook, posPageStartBlock)
-            aokset.set_bookitem_lastread(nBook, Now)
-            aokset.set_bookitem_pageStartIndented(nBook, bPageStartIndented)
+            aokset.bookitem_bookmarkauto(nBook) = posPageStartBlock
+            aokset.bookitem_lastread(nBook) = Now
+            aokset.bookitem_pageStartIndented(nBook) = bPageStartIndented
         End If
 
     End Sub
@@ -635,21 +635,21 @@ Partial Public Class frmView
             Me.Refresh()
         End If
         If sender Is Me.mnuCx_page_jump1 Then 'jump1
-            posPageStartBlock = aokset.get_bookitem_bookmarklist(nBook, 0)
+            posPageStartBlock = aokset.bookitem_bookmarklist(nBook, 0)
             linePageStartBlock = 0
             bPageStartIndented = IsThisPosInIndentBlock(posPageStartBlock)
             DrawScreen(True, 0)
             Me.Refresh()
         End If
         If sender Is Me.mnuCx_page_jump2 Then 'jump2
-            posPageStartBlock = aokset.get_bookitem_bookmarklist(nBook, 1)
+            posPageStartBlock = aokset.bookitem_bookmarklist(nBook, 1)
             linePageStartBlock = 0
             bPageStartIndented = IsThisPosInIndentBlock(posPageStartBlock)
             DrawScreen(True, 0)
             Me.Refresh()
         End If
         If sender Is Me.mnuCx_page_jump3 Then 'jump3
-            posPageStartBlock = aokset.get_bookitem_bookmarklist(nBook, 2)
+            posPageStartBlock = aokset.bookitem_bookmarklist(nBook, 2)
             linePageStartBlock = 0
             bPageStartIndented = IsThisPosInIndentBlock(posPageStartBlock)
             DrawScreen(True, 0)
@@ -659,13 +659,13 @@ Partial Public Class frmView
         If sender Is Me.mnuCx_page_mark1 Then
             ' A mark stores posPageStartBlock only. A page that starts partway through a block is
             ' marked at the block start.
-            aokset.set_bookitem_bookmarklist(nBook, 0, posPageStartBlock)
+            aokset.bookitem_bookmarklist(nBook, 0) = posPageStartBlock
         End If
         If sender Is Me.mnuCx_page_mark2 Then
-            aokset.set_bookitem_bookmarklist(nBook, 1, posPageStartBlock)
+            aokset.bookitem_bookmarklist(nBook, 1) = posPageStartBlock
         End If
         If sender Is Me.mnuCx_page_mark3 Then
-            aokset.set_bookitem_bookmarklist(nBook, 2, posPageStartBlock)
+            aokset.bookitem_bookmarklist(nBook, 2) = posPageStartBlock
         End If
 
     End Sub
@@ -745,7 +745,7 @@ Partial Public Class frmView
 
     '文字へメニュー処理
 
-    Private Sub mnuCx_font_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCx_font.Click
+    Private Sub mnuCx_font_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCx_font.Click, mnuCx_font_basebold.Click, mnuCx_font_rubybold.Click
 
         If sender Is Me.mnuCx_font_basebold Then
             ' Toggles between 0 and 1. Any other stored value becomes 0.
@@ -766,7 +766,7 @@ Partial Public Class frmView
 
     End Sub
 
-    Private Sub mnuCx_disp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCx_disp.Click, mnuCx_disp_progress.Click
+    Private Sub mnuCx_disp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCx_disp.Click, mnuCx_disp_progress.Click, mnuCx_disp_aozora.Click, mnuCx_disp_etctag.Click, mnuCx_disp_invertcolor.Click, mnuCx_disp_showbookname.Click, mnuCx_disp_debugframe.Click
 
         If sender Is Me.mnuCx_disp_progress Then
             aokset.Screen().bProgress = Not aokset.Screen().bProgress
@@ -794,7 +794,7 @@ Partial Public Class frmView
 
     End Sub
 
-    Private Sub mnuCx_find_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCx_find_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCx_find.Click
 
         ' Find and text view do nothing in smart phone mode apart from showing the message.
         If aokset.IsSmartPhoneMode Then
@@ -818,7 +818,7 @@ Partial Public Class frmView
 
     End Sub
 
-    Private Sub mnuCx_text_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuCx_text_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCx_text.Click
 
         If aokset.IsSmartPhoneMode Then
             MessageBox.Show("このプラットフォームでは動作しません")
