@@ -1,0 +1,9 @@
+#!/usr/bin/env bash
+# Builds the program and its tests, then runs the tests under Mono on a virtual display, with
+# HOME (the program's Personal folder) in a temporary folder.
+set -euo pipefail
+cd "$(dirname "$0")"
+dotnet build tests/aokoneko.Tests -nologo -v q
+runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+HOME="$(mktemp -d)" MONO_IOMAP=all xvfb-run -a -s "-screen 0 1024x768x24" \
+    mono "$runner" tests/aokoneko.Tests/bin/Debug/net48/aokoneko.Tests.dll -noshadow
