@@ -5,5 +5,5 @@ set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build tests/aokoneko.Tests -nologo -v q
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
-HOME="$(mktemp -d)" MONO_IOMAP=all xvfb-run -a -s "-screen 0 1024x768x24" \
-    mono "$runner" tests/aokoneko.Tests/bin/Debug/net48/aokoneko.Tests.dll -noshadow
+HOME="$(mktemp -d)" MONO_IOMAP=all timeout 1800 xvfb-run -a -s "-screen 0 1024x768x24" \
+    mono "$runner" tests/aokoneko.Tests/bin/Debug/net48/aokoneko.Tests.dll -noshadow "$@"

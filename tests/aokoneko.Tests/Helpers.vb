@@ -8,12 +8,30 @@ Imports System.Reflection
 ''' </summary>
 Module Helpers
     Public Home As String
+    Private bHandlerSet As Boolean
+    Private Failure As Exception
 
     ''' <summary>
     ''' Starts each test with no settings files in the Personal folder (HOME, which the test
     ''' command points at a temporary folder) and a new empty working folder for its books.
     ''' </summary>
     Function NewHome() As String
+        If Not bHandlerSet Then
+            ' An exception in a handler would show Mono's exception dialog and hold the run:
+            ' the open forms are closed instead and the exception is thrown by the next NewHome.
+            AddHandler Application.ThreadException, Sub(sender, e)
+                                                        Failure = e.Exception
+                                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+                                                            f.Close()
+                                                        Next
+                                                    End Sub
+            bHandlerSet = True
+        End If
+        If Failure IsNot Nothing Then
+            Dim ex As Exception = Failure
+            Failure = Nothing
+            Throw New Exception("an earlier handler failed", ex)
+        End If
         Dim personal As String = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
         If Directory.Exists(Path.Combine(personal, "aozorakoneko")) Then Directory.Delete(Path.Combine(personal, "aozorakoneko"), True)
         Home = Path.Combine(personal, "t" & Guid.NewGuid.ToString("N"))
