@@ -418,7 +418,7 @@ Partial Public Class frmView
         ' posBookMark must be set by the caller before the form loads.
         posPageStartBlock = posBookMark
 
-        SetScreenSize(Me.Width, Me.Height)
+        SetScreenSize(Me.ClientSize.Width, Me.ClientSize.Height)
         DrawScreen(True, 0)
         Me.Refresh()
 
