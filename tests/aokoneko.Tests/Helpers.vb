@@ -85,7 +85,7 @@ Module Helpers
     End Function
 
     Function ShelfList(ByVal f As frmCatalog) As OwnerDrawnListBox
-        Return CType(GetField(f, "odlbBook"), OwnerDrawnListBox)
+        Return CType(GetField(f, "_odlbBook"), OwnerDrawnListBox)
     End Function
 
     ''' <summary>
