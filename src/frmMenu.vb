@@ -376,9 +376,9 @@ Public Class frmMenu
     End Sub
 
     Private Sub frmMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' The timer with interval 0 defers wiring and ShowMenu until after Load returns, so
-        ' callers can set the public fields before showing the form.
-        Timer1.Interval = 0
+        ' The timer with the shortest interval defers wiring and ShowMenu until after Load
+        ' returns, so callers can set the public fields before showing the form.
+        Timer1.Interval = 1
         Timer1.Enabled = True
     End Sub
 

@@ -1,0 +1,155 @@
+Public Class ReaderMenuTests
+
+    Private Shared Function Settings() As aokoneko_settings
+        NewHome()
+        Dim s As aokoneko_settings = NewSettings()
+        s.AddBookitem("neko", WriteBook("neko.txt", ReaderTests.SampleBook()), 0, CDate("1900/01/01"))
+        Return s
+    End Function
+
+    Private Shared Function StartPos(ByVal v As frmView) As Long
+        Return CLng(GetField(v, "posPageStartBlock"))
+    End Function
+
+    <Fact>
+    Sub FontSizeItemChangesTheSizeAndLaysThePageOut()
+        Dim s As aokoneko_settings = Settings()
+        Dim rows As New List(Of Integer)
+        ReaderTests.WithReader(s, Sub(v)
+                                      rows.Add(CInt(GetField(v, "nRowsPerPage")))
+                                      CallPrivate(v, "SetupContextMenu")
+                                      v.mnuCx_font_basesize.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = "28p").PerformClick()
+                                      rows.Add(CInt(GetField(v, "nRowsPerPage")))
+                                  End Sub)
+        Assert.Equal(28, s.Screen.nBaseFontSize)
+        Assert.True(rows(1) < rows(0))
+    End Sub
+
+    <Fact>
+    Sub AozoraItemTogglesTheStyle()
+        Dim s As aokoneko_settings = Settings()
+        Dim text As String = Nothing
+        ReaderTests.WithReader(s, Sub(v)
+                                      v.mnuCx_disp_aozora.PerformClick()
+                                      text = GetField(v, "strThisText").ToString
+                                  End Sub)
+        Assert.False(s.Screen.bAozoraStyle)
+        Assert.Contains("｜猫《ねこ》", text)
+    End Sub
+
+    <Fact>
+    Sub BookmarkTwoIsSetAndJumpedTo()
+        Dim s As aokoneko_settings = Settings()
+        Dim seen As New List(Of Long)
+        ReaderTests.WithReader(s, Sub(v)
+                                      CallPrivate(v, "SetupContextMenu")
+                                      seen.Add(If(v.mnuCx_page_jump2.Enabled, 1, 0))
+                                      v.mnuCx_page_end.PerformClick()
+                                      v.mnuCx_page_mark2.PerformClick()
+                                      seen.Add(StartPos(v))
+                                      v.mnuCx_page_start.PerformClick()
+                                      CallPrivate(v, "SetupContextMenu")
+                                      seen.Add(If(v.mnuCx_page_jump2.Enabled, 1, 0))
+                                      v.mnuCx_page_jump2.PerformClick()
+                                      seen.Add(StartPos(v))
+                                  End Sub)
+        Assert.Equal(New Long() {0, seen(1), 1, seen(1)}, seen.ToArray)
+        Assert.Equal(seen(1), s.bookitem_bookmarklist(0, 1))
+    End Sub
+
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Sub WheelTurnsPages(ByVal bNoKeyRepeat As Boolean)
+        Dim s As aokoneko_settings = Settings()
+        s.Misc.nScrollNext = 3
+        s.Misc.nScrollPrev = 4
+        s.Misc.bNoKeyRepeat = bNoKeyRepeat
+        Dim seen As New List(Of Long)
+        ReaderTests.WithReader(s, Sub(v)
+                                      Dim wheel As Action(Of UInteger) = Sub(w)
+                                                                             CallPrivate(v, "WindowProcSubClass", IntPtr.Zero, CUInt(&H20A), w, 0UI)
+                                                                             seen.Add(StartPos(v))
+                                                                             Dim t As Date = Now.AddMilliseconds(200)
+                                                                             Do While Now < t
+                                                                                 Application.DoEvents()
+                                                                             Loop
+                                                                             seen.Add(StartPos(v))
+                                                                         End Sub
+                                      wheel(&HFF880000UI)
+                                      wheel(&H780000UI)
+                                  End Sub)
+        Assert.True(seen(1) > 0)
+        Assert.Equal(0L, seen(3))
+        ' Without key repeat the page turns only when the timer fires.
+        Assert.Equal(If(bNoKeyRepeat, 0L, seen(1)), seen(0))
+    End Sub
+
+    <Fact>
+    Sub FindJumpsToTheHitsLine()
+        Dim s As aokoneko_settings = Settings()
+        Dim pos As Long
+        ReaderTests.WithReader(s, Sub(v)
+                                      WhenShown("frmFind", Sub(f)
+                                                               Dim ff As frmFind = CType(f, frmFind)
+                                                               ff.txtFind.Text = "45行目"
+                                                               ff.btnFind.PerformClick()
+                                                               ff.lbFind.SelectedIndex = 0
+                                                               ff.mnuFind_jump.PerformClick()
+                                                           End Sub)
+                                      v.mnuCx_find.PerformClick()
+                                      pos = StartPos(v)
+                                  End Sub)
+        Dim book As String = ReaderTests.SampleBook()
+        Assert.Equal(System.Text.Encoding.GetEncoding(932).GetByteCount(book.Substring(0, book.IndexOf("45行目"))), pos)
+    End Sub
+
+    <Fact>
+    Sub TextViewGetsThePageTextAndItsImages()
+        NewHome()
+        Dim s As aokoneko_settings = NewSettings()
+        s.AddBookitem("e", WriteBook("e.txt", "絵の頁［＃挿絵（fig1.png）入る］" & vbCrLf), 0, CDate("1900/01/01"))
+        Using b As New Bitmap(40, 30)
+            b.Save(Path.Combine(Home, "fig1.png"), Imaging.ImageFormat.Png)
+        End Using
+        Dim text As String = Nothing
+        Dim tabs As New List(Of String)
+        ReaderTests.WithReader(s, Sub(v)
+                                      WhenShown("frmContents", Sub(f)
+                                                                   Dim fc As frmContents = CType(f, frmContents)
+                                                                   text = fc.txtText.Text
+                                                                   fc.mnuCt_tabpage.PerformClick()
+                                                                   For Each tp As TabPage In CType(GetField(fc, "_tabctl"), TabControl).TabPages
+                                                                       tabs.Add(tp.Text)
+                                                                   Next
+                                                                   fc.mnuCt_menu_close.PerformClick()
+                                                               End Sub)
+                                      v.mnuCx_text.PerformClick()
+                                  End Sub)
+        Assert.Contains("絵の頁", text)
+        Assert.Equal("fig1.png", tabs.Last)
+    End Sub
+
+    <Fact>
+    Sub SmartPhoneMenuFontSizeReachesTheScreen()
+        Dim s As aokoneko_settings = Settings()
+        s.IsSmartPhoneMode = True
+        Dim rows As New List(Of Integer)
+        ReaderTests.WithReader(s, Sub(v)
+                                      rows.Add(CInt(GetField(v, "nRowsPerPage")))
+                                      WhenShown("frmMenu", Sub(f)
+                                                               Dim t As Date = Now.AddMilliseconds(200)
+                                                               Do While Now < t
+                                                                   Application.DoEvents()
+                                                               Loop
+                                                               Dim m As MenuItem = CType(GetField(f, "_mnuCx_font_basesize"), MenuItem)
+                                                               m.MenuItems.Cast(Of MenuItem).First(Function(x) x.Text = "28p").PerformClick()
+                                                           End Sub)
+                                      CallPrivate(v, "DoAction", 0, 0, 0)
+                                      rows.Add(CInt(GetField(v, "nRowsPerPage")))
+                                  End Sub)
+        Assert.Equal(28, s.Screen.nBaseFontSize)
+        Assert.True(rows(1) < rows(0))
+    End Sub
+
+End Class
