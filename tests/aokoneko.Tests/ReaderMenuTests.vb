@@ -152,4 +152,82 @@ Public Class ReaderMenuTests
         Assert.True(rows(1) < rows(0))
     End Sub
 
+    <Fact>
+    Sub KeysAndTapZonesTurnPages()
+        Dim s As aokoneko_settings = Settings()
+        s.Misc.nTapRight = 3
+        s.Misc.nTapLeft = 4
+        Dim seen As New List(Of Long)
+        ReaderTests.WithReader(s, Sub(v)
+                                      CallPrivate(v, "frmView_KeyDown", v, New KeyEventArgs(Keys.PageDown))
+                                      seen.Add(StartPos(v))
+                                      CallPrivate(v, "frmView_KeyDown", v, New KeyEventArgs(Keys.Right))
+                                      seen.Add(StartPos(v))
+                                      CallPrivate(v, "frmView_KeyDown", v, New KeyEventArgs(Keys.PageUp))
+                                      seen.Add(StartPos(v))
+                                      Dim tap As Action(Of Integer) = Sub(x)
+                                                                          CallPrivate(v, "frmView_MouseDown", v, New MouseEventArgs(MouseButtons.Left, 1, x, 20, 0))
+                                                                          seen.Add(StartPos(v))
+                                                                      End Sub
+                                      tap(v.ClientSize.Width - 2)
+                                      tap(2)
+                                  End Sub)
+        ' The right key is "previous page" by default.
+        Assert.True(seen(0) > 0)
+        Assert.Equal(0L, seen(1))
+        Assert.Equal(0L, seen(2))
+        Assert.Equal(seen(0), seen(3))
+        Assert.Equal(0L, seen(4))
+    End Sub
+
+    <Fact>
+    Sub ScratchPreviewsAndJumps()
+        Dim s As aokoneko_settings = Settings()
+        Dim preview As String = Nothing
+        Dim pos As Long
+        Dim map As Long() = Nothing
+        ReaderTests.WithReader(s, Sub(v)
+                                      Dim h As Integer = v.ClientSize.Height - 2
+                                      CallPrivate(v, "frmView_MouseDown", v, New MouseEventArgs(MouseButtons.Left, 1, 100, h, 0))
+                                      CallPrivate(v, "frmView_MouseMove", v, New MouseEventArgs(MouseButtons.Left, 1, v.ClientSize.Width \ 2, h, 0))
+                                      preview = v.txtScratch.Text
+                                      AnswerMessage(DialogResult.Yes)
+                                      CallPrivate(v, "frmView_MouseUp", v, New MouseEventArgs(MouseButtons.Left, 1, v.ClientSize.Width \ 2, h, 0))
+                                      pos = StartPos(v)
+                                      map = CType(GetField(v, "nScratchAddr"), Long())
+                                  End Sub)
+        Assert.Contains("行目", preview)
+        Assert.Contains(pos, map)
+        Assert.True(pos > 0)
+    End Sub
+
+    <Fact>
+    Sub MemoryInformationIsShown()
+        Dim s As aokoneko_settings = Settings()
+        Dim messages As List(Of String) = Nothing
+        ReaderTests.WithReader(s, Sub(v)
+                                      messages = AnswerMessage(DialogResult.OK)
+                                      CallPrivate(v, "DoAction", 21, 0, 0)
+                                  End Sub)
+        Dim total As String = messages.Single.Split(New String() {vbCrLf}, StringSplitOptions.None).First(Function(l) l.StartsWith("Total Physical: "))
+        Assert.True(CLng(total.Substring(16)) > 0)
+    End Sub
+
+    ''' <summary>
+    ''' Xvfb runs no window manager, so the maximized state is asked for but not seen back: the
+    ''' item's check mark shows the request.
+    ''' </summary>
+    <Fact>
+    Sub FullScreenAndBoldToggle()
+        Dim s As aokoneko_settings = Settings()
+        Dim bFull As Boolean
+        ReaderTests.WithReader(s, Sub(v)
+                                      v.mnuCx_fullscreen.PerformClick()
+                                      bFull = v.mnuCx_fullscreen.Checked
+                                      v.mnuCx_font_basebold.PerformClick()
+                                  End Sub)
+        Assert.True(bFull)
+        Assert.Equal(1, s.Screen.nBaseFontStyle)
+    End Sub
+
 End Class

@@ -82,4 +82,18 @@ Public Class ShelfListTests
         cat.Close()
     End Sub
 
+    <Fact>
+    Sub CompactLabelsProgressAndSize()
+        Dim s As aokoneko_settings = Shelf("a")
+        s.bookitem_filename(0) = WriteBook("a.txt", New String("あ"c, 1024))
+        s.bookitem_bookmarkauto(0) = 512
+        s.bookitem_lastread(0) = CDate("2006/10/10")
+        s.Screen.bListCompact = True
+        s.Screen.bListShowAutoPos = True
+        s.Screen.bListShowFileSize = True
+        Dim cat As frmCatalog = OpenCatalog(s)
+        Assert.Equal("Last:06/10/10 / Mark:25% / 2KB", ShelfList(cat).Items(0).strLastRead)
+        cat.Close()
+    End Sub
+
 End Class
