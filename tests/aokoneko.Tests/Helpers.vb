@@ -59,6 +59,20 @@ Module Helpers
         Return p
     End Function
 
+    Function Names(ByVal s As aokoneko_settings) As String
+        Return String.Join(" ", s.Booklists.Select(Function(b) b.strBookName))
+    End Function
+
+    ''' <summary>
+    ''' Lets the UI run for ms milliseconds, so timers fire.
+    ''' </summary>
+    Sub Wait(ByVal ms As Integer)
+        Dim t As Date = Now.AddMilliseconds(ms)
+        Do While Now < t
+            Application.DoEvents()
+        Loop
+    End Sub
+
     Function GetField(ByVal obj As Object, ByVal name As String) As Object
         Return obj.GetType.GetField(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(obj)
     End Function

@@ -70,10 +70,7 @@ Public Class ReaderMenuTests
                                       Dim wheel As Action(Of UInteger) = Sub(w)
                                                                              CallPrivate(v, "WindowProcSubClass", IntPtr.Zero, CUInt(&H20A), w, 0UI)
                                                                              seen.Add(StartPos(v))
-                                                                             Dim t As Date = Now.AddMilliseconds(200)
-                                                                             Do While Now < t
-                                                                                 Application.DoEvents()
-                                                                             Loop
+                                                                             Wait(200)
                                                                              seen.Add(StartPos(v))
                                                                          End Sub
                                       wheel(&HFF880000UI)
@@ -138,10 +135,7 @@ Public Class ReaderMenuTests
         ReaderTests.WithReader(s, Sub(v)
                                       rows.Add(CInt(GetField(v, "nRowsPerPage")))
                                       WhenShown("frmMenu", Sub(f)
-                                                               Dim t As Date = Now.AddMilliseconds(200)
-                                                               Do While Now < t
-                                                                   Application.DoEvents()
-                                                               Loop
+                                                               Wait(200)
                                                                Dim m As MenuItem = CType(GetField(f, "_mnuCx_font_basesize"), MenuItem)
                                                                m.MenuItems.Cast(Of MenuItem).First(Function(x) x.Text = "28p").PerformClick()
                                                            End Sub)

@@ -14,10 +14,6 @@ Public Class ScriptTests
         Return s
     End Function
 
-    Private Shared Function Names(ByVal s As aokoneko_settings) As String
-        Return String.Join(" ", s.Booklists.Select(Function(b) b.strBookName))
-    End Function
-
     <Fact>
     Sub ScriptManagesTheShelfAndItsLogIsAdded()
         Dim s As aokoneko_settings = WithScript(

@@ -1,9 +1,5 @@
 Public Class ShelfEditTests
 
-    Private Shared Function Names(ByVal s As aokoneko_settings) As String
-        Return String.Join(" ", s.Booklists.Select(Function(b) b.strBookName))
-    End Function
-
     Private Shared Function Shelf(ByVal ParamArray names As String()) As aokoneko_settings
         NewHome()
         Dim s As aokoneko_settings = NewSettings()
