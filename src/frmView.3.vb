@@ -57,6 +57,8 @@ Partial Public Class frmView
         linePageRowArray = New List(Of Long)
         lineIndentedArray = New List(Of Boolean)
         ReDim nScratchAddr(100)
+        sfTypo = New StringFormat(StringFormat.GenericTypographic)
+        sfTypo.FormatFlags = sfTypo.FormatFlags Or StringFormatFlags.MeasureTrailingSpaces
 
         ' タップ領域（画面の割合）
         nTapLeftArea = 25
@@ -248,8 +250,6 @@ Partial Public Class frmView
         fRubyEm = fntRuby.Size
         letterCacheBmp = New Bitmap(CInt(fEm * 2) + 2, CInt(fEm) + 2)
         letterCache.Clear()
-        sfTypo = New StringFormat(StringFormat.GenericTypographic)
-        sfTypo.FormatFlags = sfTypo.FormatFlags Or StringFormatFlags.MeasureTrailingSpaces
 
         nProgressMargin = fntProg.Height + 4
         Dim fTextHeight As Single = height - scr.margin * 2
