@@ -70,7 +70,7 @@ Public Class frmFind
             position = positionLineHead
             FsReadLineForward(positionLineHead, listWork)
             line_read = c.GetString(listWork.ToArray, 0, listWork.Count)
-            If line_read Is Nothing Or dataAddrEnd <= positionLineHead Then
+            If line_read Is Nothing Or dataAddrEnd <= position Then
                 Exit Do
             Else
                 Sentence_clean(line_read)

@@ -54,14 +54,15 @@ Public Class OwnerDrawnListBox
     End Property
 
     ''' <summary>
-    ''' -1 for none. Setting it selects the row and redraws.
+    ''' -1 for none. Setting it selects the row and redraws. An index past the rows is kept, for
+    ''' a book the shelf holds before the rows are rebuilt.
     ''' </summary>
     Public Property SelectedIndex() As Integer
         Get
             Return _selectedIndex
         End Get
         Set(ByVal value As Integer)
-            If value < -1 Or _items.Count <= value Then value = -1
+            If value < -1 Then value = -1
             _selectedIndex = value
             Invalidate()
         End Set

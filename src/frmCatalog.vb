@@ -148,7 +148,6 @@ Public Class frmCatalog
                                 ' Size is shown in whole kilobytes. For example, 1536000 bytes
                                 ' shows as 1,500KB.
                                 bookitem.strLastRead = bookitem.strLastRead & " / " & Fix(.Length / 1024).ToString("#,##0") & "KB"
-                                bookitem.strScript = bookitem.strScript & " / " & Fix(.Length / 1024).ToString("#,##0") & "KB"
                             End If
                         End With
                     End If

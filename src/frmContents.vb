@@ -256,6 +256,8 @@ Public Class frmContents
 
         'ページ送りの機能を使える
         bResizeOk = True
+        ' The index was 0 already, so the tab's menu items are set here.
+        tabctl_SelectedIndexChanged(Nothing, Nothing)
 
     End Sub
 

@@ -146,13 +146,24 @@ Public Class frmSetting
 
     Private Sub btnColor_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim txt As TextBox = CType(CType(sender, Button).Tag, TextBox)
-        dlgColor.Color = Color.FromArgb(CInt(txt.Text))
+        Dim n As Integer
+        If Integer.TryParse(txt.Text, n) Then dlgColor.Color = Color.FromArgb(n)
         If dlgColor.ShowDialog() = Windows.Forms.DialogResult.OK Then
             txt.Text = dlgColor.Color.ToArgb.ToString
         End If
     End Sub
 
     Private Sub mnuOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuOk.Click
+        ' 数値の欄をすべて確かめてから書き戻す
+        For Each strPage As String() In strPages
+            For i As Integer = 1 To strPage.Length - 1 Step 2
+                Dim n As Integer
+                If strPage(i).EndsWith("Color") AndAlso Not Integer.TryParse(Me.Controls.Find(strPage(i), True)(0).Text, n) Then
+                    MessageBox.Show(strPage(i + 1) & "には数値を入れてください。", "設定", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
+                    Exit Sub
+                End If
+            Next
+        Next
         For Each strPage As String() In strPages
             For i As Integer = 1 To strPage.Length - 1 Step 2
                 Dim owner As Object = Nothing

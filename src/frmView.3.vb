@@ -20,6 +20,7 @@ Partial Public Class frmView
         AddHandler Me.MouseUp, AddressOf frmView_MouseUp
         AddHandler Me.Paint, AddressOf frmView_Paint
         AddHandler Me.Resize, AddressOf frmView_Resize
+        AddHandler Me.MouseWheel, AddressOf frmView_MouseWheel
 
         '青空文庫形式のタグ
         tagRubySeparate = "｜"c
@@ -48,7 +49,7 @@ Partial Public Class frmView
         strFontList = New List(Of String)
         Using ccInstFont As New System.Drawing.Text.InstalledFontCollection
             For Each ff As FontFamily In ccInstFont.Families
-                strFontList.Add(ff.Name)
+                If Not strFontList.Contains(ff.Name) Then strFontList.Add(ff.Name)
             Next
         End Using
         strThisText = New StringBuilder
@@ -69,6 +70,14 @@ Partial Public Class frmView
 
     Public Sub SetSettingsObject(ByRef obj As aokoneko_settings)
         aokset = obj
+    End Sub
+
+    ''' <summary>
+    ''' No window message reaches the subclass here, so a wheel notch is handed to it as
+    ''' WM_MOUSEWHEEL, with the delta in the high word of wParam.
+    ''' </summary>
+    Private Sub frmView_MouseWheel(ByVal sender As Object, ByVal e As MouseEventArgs)
+        WindowProcSubClass(Me.Handle, WM_MOUSEWHEEL, CUInt((e.Delta And &HFFFF) * 65536L), 0)
     End Sub
 
     '=============================
@@ -269,9 +278,11 @@ Partial Public Class frmView
 
     ''' <summary>
     ''' Rebuilds the bitmap, fonts and brushes for the form's size and the settings, then redraws
-    ''' the page from the current start.
+    ''' the page from the start of its block, since rows of the old layout no longer fit.
     ''' </summary>
     Public Sub ReconstructScreen()
+        linePageStartBlock = 0
+        bPageStartIndented = IsThisPosInIndentBlock(posPageStartBlock)
         SetScreenSize(Me.ClientSize.Width, Me.ClientSize.Height)
         DrawScreen(True, 0)
         Me.Refresh()

@@ -67,14 +67,14 @@ Public Class ReaderMenuTests
         s.Misc.bNoKeyRepeat = bNoKeyRepeat
         Dim seen As New List(Of Long)
         ReaderTests.WithReader(s, Sub(v)
-                                      Dim wheel As Action(Of UInteger) = Sub(w)
-                                                                             CallPrivate(v, "WindowProcSubClass", IntPtr.Zero, CUInt(&H20A), w, 0UI)
+                                      Dim wheel As Action(Of Integer) = Sub(d)
+                                                                            CallPrivate(v, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 0, 0, d))
                                                                              seen.Add(StartPos(v))
                                                                              Wait(200)
                                                                              seen.Add(StartPos(v))
                                                                          End Sub
-                                      wheel(&HFF880000UI)
-                                      wheel(&H780000UI)
+                                      wheel(-120)
+                                      wheel(120)
                                   End Sub)
         Assert.True(seen(1) > 0)
         Assert.Equal(0L, seen(3))
@@ -102,6 +102,34 @@ Public Class ReaderMenuTests
     End Sub
 
     <Fact>
+    Sub FindSearchesTheLastLine()
+        Dim s As aokoneko_settings = Settings()
+        Using ff As New frmFind
+            ff.SetSettingsObject(s)
+            ff.txtFind.Text = "60行目"
+            CallPrivate(ff, "FindString")
+            Assert.Equal(1, ff.lbFind.Items.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Sub NextFontVisitsEveryInstalledFamily()
+        Dim s As aokoneko_settings = Settings()
+        Dim families As List(Of String)
+        Using fc As New System.Drawing.Text.InstalledFontCollection
+            families = fc.Families.Select(Function(ff) ff.Name).Distinct.OrderBy(Function(n) n).ToList
+        End Using
+        Dim seen As New List(Of String)
+        ReaderTests.WithReader(s, Sub(v)
+                                      For i As Integer = 1 To families.Count
+                                          CallPrivate(v, "DoAction", 5, 0, 0)
+                                          seen.Add(s.Screen.strBaseFont)
+                                      Next
+                                  End Sub)
+        Assert.Equal(families, seen.OrderBy(Function(n) n).ToList)
+    End Sub
+
+    <Fact>
     Sub TextViewGetsThePageTextAndItsImages()
         NewHome()
         Dim s As aokoneko_settings = NewSettings()
@@ -111,11 +139,14 @@ Public Class ReaderMenuTests
         End Using
         Dim text As String = Nothing
         Dim tabs As New List(Of String)
+        Dim picopen As New List(Of Boolean)
         ReaderTests.WithReader(s, Sub(v)
                                       WhenShown("frmContents", Sub(f)
                                                                    Dim fc As frmContents = CType(f, frmContents)
                                                                    text = fc.txtText.Text
+                                                                   picopen.Add(fc.mnuCt_menu_picopen.Enabled)
                                                                    fc.mnuCt_tabpage.PerformClick()
+                                                                   picopen.Add(fc.mnuCt_menu_picopen.Enabled)
                                                                    For Each tp As TabPage In CType(GetField(fc, "_tabctl"), TabControl).TabPages
                                                                        tabs.Add(tp.Text)
                                                                    Next
@@ -125,6 +156,7 @@ Public Class ReaderMenuTests
                                   End Sub)
         Assert.Contains("絵の頁", text)
         Assert.Equal("fig1.png", tabs.Last)
+        Assert.Equal(New Boolean() {False, True}, picopen.ToArray)
     End Sub
 
     <Fact>

@@ -186,6 +186,20 @@ Public Class ReaderTests
         Assert.DoesNotContain("未知の注記", texts(1))
     End Sub
 
+    <Fact>
+    Sub RelayoutStartsThePageAtItsParagraph()
+        Dim s As aokoneko_settings = Settings("冒頭" & New String("猫"c, 4000) & vbCrLf)
+        Dim seen As New List(Of String)
+        WithReader(s, Sub(v)
+                          Act(v, 3)
+                          seen.Add(Start(v))
+                          Act(v, 7)
+                          seen.Add(GetField(v, "strThisText").ToString)
+                      End Sub)
+        Assert.NotEqual("0/0", seen(0))
+        Assert.StartsWith("冒頭", seen(1))
+    End Sub
+
     ''' <summary>
     ''' Opened with resume, since opening from the start refuses an empty file.
     ''' </summary>

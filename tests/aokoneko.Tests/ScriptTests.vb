@@ -39,6 +39,19 @@ Public Class ScriptTests
     End Sub
 
     <Fact>
+    Sub ScriptSelectsABookItHasJustAdded()
+        Dim s As aokoneko_settings = WithScript(
+            "addbookfile ""{Home}/lib/a.txt"", name_filename" & vbCrLf &
+            "addbookfile ""{Home}/lib/sub/x.txt"", name_filename" & vbCrLf &
+            "selectbook ""*x.txt""" & vbCrLf)
+        Dim cat As frmCatalog = OpenCatalog(s)
+        ShelfList(cat).SelectedIndex = 0
+        cat.mnuSk_open_execscript.PerformClick()
+        Assert.Equal("x", s.Booklists(ShelfList(cat).SelectedIndex).strBookName)
+        cat.Close()
+    End Sub
+
+    <Fact>
     Sub SyntaxErrorRejectsTheWholeScript()
         Dim s As aokoneko_settings = WithScript(
             "addbookfile ""{Home}/lib/a.txt"", name_filename" & vbCrLf &

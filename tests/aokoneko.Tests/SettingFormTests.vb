@@ -33,6 +33,24 @@ Public Class SettingFormTests
     End Sub
 
     <Fact>
+    Sub OkWithALetterInAColourFieldKeepsTheFormAndTheSettings()
+        NewHome()
+        Dim s As aokoneko_settings = NewSettings()
+        Using f As New frmSetting
+            f.SetSettingsObject(s)
+            f.Show()
+            CType(f.Controls.Find("nTapCenter", True)(0), ComboBox).SelectedIndex = 3
+            f.Controls.Find("nTextColor", True)(0).Text = "abc"
+            Dim messages As List(Of String) = AnswerMessage(DialogResult.OK)
+            f.mnuOk.PerformClick()
+            Assert.Contains("文字色", messages.Single)
+            Assert.True(f.Visible)
+        End Using
+        Assert.Equal(0, s.Misc.nTapCenter)
+        Assert.Equal(Color.Black.ToArgb, s.Screen.nTextColor)
+    End Sub
+
+    <Fact>
     Sub CancelChangesNothing()
         Dim s As aokoneko_settings = Edit(False, False)
         Assert.Equal(0, s.Misc.nTapCenter)

@@ -83,6 +83,17 @@ Public Class ShelfListTests
     End Sub
 
     <Fact>
+    Sub SizeIsShownOnceOnBookAndScriptRows()
+        Dim s As aokoneko_settings = Shelf()
+        s.AddBookitem("a", WriteBook("a.txt", New String("あ"c, 1024)), 0, CDate("1900/01/01"))
+        s.AddBookitem("s", WriteBook("s.koneko", New String("a"c, 1024)), 0, CDate("1900/01/01"))
+        s.Screen.bListShowFileSize = True
+        Dim cat As frmCatalog = OpenCatalog(s)
+        Assert.Equal(New String() {"最後に読んだ日：未読 / 2KB", "koneko script 最後に読んだ日：未読 / 1KB"}, ShelfList(cat).Items.Select(Function(b) b.strScript & b.strLastRead).ToArray)
+        cat.Close()
+    End Sub
+
+    <Fact>
     Sub CompactLabelsProgressAndSize()
         Dim s As aokoneko_settings = Shelf("a")
         s.bookitem_filename(0) = WriteBook("a.txt", New String("あ"c, 1024))
