@@ -114,12 +114,12 @@ Public Class frmFind
         Cursor.Current = Cursors.Default
     End Sub
 
-    Private Sub Sentence_clean(ByVal strSentence As String)
-        strSentence.Replace(vbCrLf, Nothing)
-        strSentence.Replace(vbCr, Nothing)
-        strSentence.Replace(vbLf, Nothing)
-        strSentence.Replace(vbNewLine, Nothing)
-        strSentence.Replace(vbTab, Nothing)
+    Private Sub Sentence_clean(ByRef strSentence As String)
+        strSentence = strSentence.Replace(vbCrLf, Nothing)
+        strSentence = strSentence.Replace(vbCr, Nothing)
+        strSentence = strSentence.Replace(vbLf, Nothing)
+        strSentence = strSentence.Replace(vbNewLine, Nothing)
+        strSentence = strSentence.Replace(vbTab, Nothing)
     End Sub
 
 

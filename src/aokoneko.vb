@@ -100,9 +100,9 @@ Module aokoneko
             End If
         End If
 
-        frmCatalog.SetSettingsObject(settings)
-        frmCatalog.SetProfileObejct(profile)
-        frmCatalog.ShowDialog()
+        frmCat.SetSettingsObject(settings)
+        frmCat.SetProfileObejct(profile)
+        frmCat.ShowDialog()
     End Sub
 
     Public Declare Function GetDC Lib "Coredll.dll" Alias "GetDC" _

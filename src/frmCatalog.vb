@@ -692,14 +692,18 @@ Public Class frmCatalog
             End If
 
             Dim FormView As New frmView
-            ' This path has no Try, so an exception from CheckCode here leaves the handler.
-            If FormView.CheckCode(aokset.bookitem_filename(ns)).Equals(System.Text.Encoding.GetEncoding(932)) = False Then
-                MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
-                    & "指定したファイルはSHIFT-JIS形式ではありません。", "読み込みエラー", _
-                    MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
-                FormView.Dispose()
-                Exit Sub
-            End If
+            ' As when opening from the start, a CheckCode result of Nothing throws on Equals and
+            ' is caught, and the book still opens.
+            Try
+                If FormView.CheckCode(aokset.bookitem_filename(ns)).Equals(System.Text.Encoding.GetEncoding(932)) = False Then
+                    MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
+                        & "指定したファイルはSHIFT-JIS形式ではありません。", "読み込みエラー", _
+                        MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
+                    FormView.Dispose()
+                    Exit Sub
+                End If
+            Catch ex As Exception
+            End Try
 
             Cursor.Current = Cursors.WaitCursor
             FormView.SetSettingsObject(aokset)

@@ -186,6 +186,7 @@ Public Class frmContents
 
                     Catch ex As Exception
                         ' 読み込みエラー時のフォールバック処理
+                        If bmp IsNot Nothing AndAlso pic.Image IsNot bmp Then bmp.Dispose()
                         lbl.Location = New Point(0, 0)
                         lbl.Size = tabctl.TabPages(nSelTab).Size
                         lbl.Text = strFileNameList.Item(nSelTab - 1) & " の読み込み時エラー。画像ピクセルサイズが大きな画像は読み込めません。[メニュー] > [画像ビューアで開く] の外部ツールで開けるかもしれません。"
@@ -201,6 +202,7 @@ Public Class frmContents
     '
     Private Sub frmContents_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         bResizeOk = False
+        If (Not (pic.Image Is Nothing)) Then pic.Image.Dispose()
     End Sub
 
     '=============================

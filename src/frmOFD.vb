@@ -178,7 +178,7 @@ Public Class frmOFD
                 lvi2.Checked = Not lvi2.Checked
             End If
             ' The reload is left to a timer tick so the list is not cleared inside its own
-            ' ItemActivate handler; this BeginUpdate is matched by the EndUpdate in LoadListView.
+            ' ItemActivate handler; this BeginUpdate is matched by the EndUpdate in the timer's tick.
             lvFile.BeginUpdate()
             _listupdatetimer.Enabled = True
         End If
@@ -200,6 +200,7 @@ Public Class frmOFD
     Private Sub _listupdatetimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
         _listupdatetimer.Enabled = False
         LoadListView()
+        lvFile.EndUpdate()
     End Sub
 
     Private Sub mnuOfg_up_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOfd_up.Click
@@ -240,6 +241,8 @@ Public Class frmOFD
                                MessageBoxIcon.Question, _
                                MessageBoxDefaultButton.Button2) = _
                                Windows.Forms.DialogResult.Cancel Then
+                FileNameList.Clear()
+                DirNameList.Clear()
                 Exit Sub
             End If
         ElseIf file_count = 0 Then

@@ -591,11 +591,11 @@ Partial Public Class frmView
             '0xA1A0～0xFEFE
             If ((&HA1 <= bt1 AndAlso bt1 <= &HFE) AndAlso (&HA1 <= bt2 AndAlso bt2 <= &HFE)) OrElse
                 (bt1 = &H8E AndAlso bt2 >= &HA1 AndAlso bt2 <= &HDF) Then
-                ' Two-byte EUC pairs and 0x8E-led half-width kana add 2. Three-byte 0x8E sequences
+                ' Two-byte EUC pairs and 0x8E-led half-width kana add 2. Three-byte 0x8F sequences
                 ' add 3 and advance i the same way.
                 xe += 2
                 i = i + 1
-            ElseIf ((reallen - 2 > i) AndAlso bt1 = &H8E AndAlso (&HA1 <= bt2 AndAlso bt2 <= &HFE) AndAlso (&HA1 <= byts(i + 2) AndAlso byts(i + 2) <= &HFE)) Then
+            ElseIf ((reallen - 2 > i) AndAlso bt1 = &H8F AndAlso (&HA1 <= bt2 AndAlso bt2 <= &HFE) AndAlso (&HA1 <= byts(i + 2) AndAlso byts(i + 2) <= &HFE)) Then
                 xe += 3
                 i = i + 2
             End If

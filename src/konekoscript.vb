@@ -949,6 +949,7 @@ Restart:
             Try
                 Dim proc As System.Diagnostics.Process
                 proc = System.Diagnostics.Process.Start(_execPathName, _param)
+                If proc IsNot Nothing Then proc.Dispose()
             Catch ex As System.Exception
                 Throw New ApplicationException(String.Format("{0} の実行が失敗しました: " & vbCrLf & "{1}" & vbCrLf & "「{2}」「{3}」", "run", ex.Message, _execPathName, _param), ex)
             End Try
@@ -987,6 +988,7 @@ Restart:
                 Dim proc As System.Diagnostics.Process
                 proc = System.Diagnostics.Process.Start(_execPathName, _param)
                 proc.WaitForExit()
+                proc.Dispose()
             Catch ex As System.Exception
                 Throw New ApplicationException(String.Format("{0} の実行が失敗しました: " & vbCrLf & "{1}" & vbCrLf & "「{2}」「{3}」", "runsync", ex.Message, _execPathName, _param), ex)
             End Try
@@ -1650,9 +1652,13 @@ restartMovingKonekoBottom:
                         isFirstFile = True
                     Next
 
+                    ' Each move shifts the entries after it up by one, so nMovedLogs keeps the
+                    ' scan on the entry that comes next.
+                    Dim nMovedLogs As Integer = 0
                     For i As Integer = 0 To _aokset.Booklists.Count - 1
-                        If IO.Path.GetFileName(_aokset.Booklists(i).strBookFileName.ToLower) Like "konekoscript_?_log.txt" Then
-                            _aokset.MoveBookItem(i, _aokset.GetBookitemCount)
+                        If IO.Path.GetFileName(_aokset.Booklists(i - nMovedLogs).strBookFileName.ToLower) Like "konekoscript_?_log.txt" Then
+                            _aokset.MoveBookItem(i - nMovedLogs, _aokset.GetBookitemCount)
+                            nMovedLogs += 1
                         End If
 
                     Next
@@ -1906,9 +1912,9 @@ restartMovingKonekoBottom:
                     ' endscript, restartscript or endapplication inside a block throws through
                     ' here and through the block up to Exec, so it acts on the whole script, not
                     ' just the block.
-                    _commadnblock_yes.Execute()
+                    Return _commadnblock_yes.Execute()
                 Else
-                    _commandblock_no.Execute()
+                    Return _commandblock_no.Execute()
                 End If
             Else
                 _log.Write(String.Format("! Error: {0} 表示するメッセージが指定されていません", "question"))

@@ -35,6 +35,23 @@ Public Class OpenBookTests
     End Sub
 
     <Fact>
+    Sub BookOfPlainLettersOpensFromABookmark()
+        NewHome()
+        Dim s As aokoneko_settings = NewSettings()
+        s.AddBookitem("plain", WriteBook("plain.txt", "Plain letters only." & vbCrLf), 0, CDate("1900/01/01"))
+        Dim cat As frmCatalog = OpenCatalog(s)
+        ShelfList(cat).SelectedIndex = 0
+        Dim opened As Boolean = False
+        WhenShown("frmView", Sub(f)
+                                 opened = True
+                                 CType(f, frmView).mnuCx_close.PerformClick()
+                             End Sub)
+        cat.mnuSk_open_bookmark1.PerformClick()
+        Assert.True(opened)
+        cat.Close()
+    End Sub
+
+    <Fact>
     Sub MissingAndNonShiftJisBooksAreRefused()
         NewHome()
         Dim s As aokoneko_settings = NewSettings()

@@ -53,6 +53,26 @@ Public Class ShelfEditTests
     End Sub
 
     <Fact>
+    Sub FolderCancelledAtTheQuestionIsNotAddedLater()
+        Dim s As aokoneko_settings = Shelf("old")
+        MakeLibrary()
+        Dim cat As frmCatalog = OpenCatalog(s)
+        WhenShown("frmOFD", Sub(f)
+                                Dim ofd As frmOFD = CType(f, frmOFD)
+                                For Each row As String In {"sub", "a.txt"}
+                                    For Each it As ListViewItem In ofd.lvFile.Items
+                                        it.Checked = it.Text = row
+                                    Next
+                                    AnswerMessage(DialogResult.Cancel)
+                                    ofd.mnuOfd_ok.PerformClick()
+                                Next
+                            End Sub)
+        cat.mnuSk_menu_addbook.PerformClick()
+        Assert.Equal("old a", Names(s))
+        cat.Close()
+    End Sub
+
+    <Fact>
     Sub ReplaceTakesTheTickedBooksInstead()
         Dim s As aokoneko_settings = Shelf("old1", "old2")
         MakeLibrary()
