@@ -39,6 +39,7 @@ Public Class OpenBookTests
         NewHome()
         Dim s As aokoneko_settings = NewSettings()
         s.AddBookitem("plain", WriteBook("plain.txt", "Plain letters only." & vbCrLf), 0, CDate("1900/01/01"))
+        s.bookitem_bookmarklist(0, 0) = 5
         Dim cat As frmCatalog = OpenCatalog(s)
         ShelfList(cat).SelectedIndex = 0
         Dim opened As Boolean = False
