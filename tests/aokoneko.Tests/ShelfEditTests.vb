@@ -63,7 +63,7 @@ Public Class ShelfEditTests
                                     For Each it As ListViewItem In ofd.lvFile.Items
                                         it.Checked = it.Text = row
                                     Next
-                                    AnswerMessage(DialogResult.Cancel)
+                                    If row = "sub" Then AnswerMessage(DialogResult.Cancel)
                                     ofd.mnuOfd_ok.PerformClick()
                                 Next
                             End Sub)
