@@ -429,7 +429,7 @@ Partial Public Class frmView
         SetSubclass(Me.Handle)
         Me._wheeltimer = New Timer
         Me._wheeltimer.Enabled = False
-        AddHandler Me._wheeltimer.Tick, AddressOf Me._drawtimer_Tick
+        AddHandler Me._wheeltimer.Tick, AddressOf Me._wheeltimer_Tick
 
         Me._delayCommandTimer = New Timer
         Me._delayCommandTimer.Enabled = False
@@ -875,13 +875,13 @@ Partial Public Class frmView
 
     Public Function CreateRotatedFont(ByRef g As Graphics, ByVal fontname As String, ByVal fontsize As Long, ByVal angleInDegrees As Integer, ByVal bClearType As Boolean, ByVal bBold As Boolean) As Font
 
-        Dim Vscreenheight As Integer
+        Dim nBaseDpi As Integer
         Dim LF As New LogFont
 
         ' Scales points to device pixels against 96 DPI and truncates. Example: 12 at 192 DPI
         ' gives a height of 24.
-        Vscreenheight = 96 'なぜか96
-        LF.Height = CInt(Fix(fontsize * (g.DpiY / Vscreenheight)))
+        nBaseDpi = 96 'なぜか96
+        LF.Height = CInt(Fix(fontsize * (g.DpiY / nBaseDpi)))
 
         ' LOGFONT angles are in tenths of a degree, so 90 becomes 900. Orientation is set equal to
         ' Escapement so the glyphs rotate with the baseline.
@@ -910,7 +910,7 @@ Partial Public Class frmView
 
     End Function
 
-    Public Function GetCurrnetFontAscent(ByRef hDC As IntPtr) As Integer
+    Public Function GetCurrentFontAscent(ByRef hDC As IntPtr) As Integer
 
         Dim nResult As Integer
         Dim tm As New TEXTMETRIC

@@ -145,8 +145,8 @@ Partial Public Class frmView
         Dim j As Integer = 0
         Dim k As Integer
         Dim strTmp As String
-        Dim strFirst As UnicodeCharType
-        Dim strNext As UnicodeCharType
+        Dim typeThis As UnicodeCharType
+        Dim typeNext As UnicodeCharType
         Dim tagItem As tagset
         Dim strCheck As Char()
 
@@ -227,8 +227,8 @@ Partial Public Class frmView
         Loop
 
 
-        strFirst = UnicodeCharType.char_unknown
-        strNext = UnicodeCharType.char_unknown
+        typeThis = UnicodeCharType.char_unknown
+        typeNext = UnicodeCharType.char_unknown
         For Each tagItem In tagList
 
             If tagItem.bRuby Then
@@ -248,38 +248,38 @@ Partial Public Class frmView
                         tagItem.strSentence = tagItem.strSentence.Replace(tagRubySeparate, "")
                         tagItem.nTagStart = tagItem.strSentence.Length - k + 1
                     Else
-                        strNext = UnicodeCharType.char_unknown
+                        typeNext = UnicodeCharType.char_unknown
                         ' Without a separator, the scan runs back from the end while characters
                         ' keep one type, and the base starts after the first change. An unknown
-                        ' character resets strNext, so it never ends a run and joins the runs on
+                        ' character resets typeNext, so it never ends a run and joins the runs on
                         ' either side. With no change, nTagStart stays 0 and the whole sentence is
                         ' the base.
                         For j = tagItem.strSentence.Length - 1 To 0 Step -1
 
                             '文字の属性取得
-                            strFirst = CheckUnicodeCharType(tagItem.strSentence(j))
+                            typeThis = CheckUnicodeCharType(tagItem.strSentence(j))
 
-                            If (tagItem.strSentence(j) = "ー") And ((strNext = UnicodeCharType.char_hira) Or (strNext = UnicodeCharType.char_kata) Or (strNext = UnicodeCharType.char_unknown)) Then
+                            If (tagItem.strSentence(j) = "ー") And ((typeNext = UnicodeCharType.char_hira) Or (typeNext = UnicodeCharType.char_kata) Or (typeNext = UnicodeCharType.char_unknown)) Then
                                 '「ー」は前の文字と同じに扱う（ひらがな・カタカナ・不明の場合のみ）
-                                strFirst = UnicodeCharType.char_unknown
+                                typeThis = UnicodeCharType.char_unknown
                             End If
                             If tagItem.strSentence(j) = "・" Then
                                 '「・」は不明文字に扱う
-                                strFirst = UnicodeCharType.char_unknown
+                                typeThis = UnicodeCharType.char_unknown
                             End If
                             If (tagItem.strSentence(j) = "※") Then
                                 '旧字体の漢字マーク
-                                strFirst = UnicodeCharType.char_kanji
+                                typeThis = UnicodeCharType.char_kanji
                             End If
 
-                            ' strNext is the type of the character to the right of j, since the
+                            ' typeNext is the type of the character to the right of j, since the
                             ' scan runs backwards.
-                            If ((strNext <> strFirst) And (strNext <> UnicodeCharType.char_unknown) And (strFirst <> UnicodeCharType.char_unknown)) Then
+                            If ((typeNext <> typeThis) And (typeNext <> UnicodeCharType.char_unknown) And (typeThis <> UnicodeCharType.char_unknown)) Then
                                 tagItem.nTagStart = j + 1
                                 Exit For
                             End If
 
-                            strNext = strFirst
+                            typeNext = typeThis
                         Next
                     End If
 
@@ -749,7 +749,7 @@ Partial Public Class frmView
     ''' <summary>
     ''' Disables the timer first, so each firing performs one page action.
     ''' </summary>
-    Private Sub _drawtimer_Tick(sender As Object, e As EventArgs)
+    Private Sub _wheeltimer_Tick(sender As Object, e As EventArgs)
         'キー押しっぱなしにおける連続入力の抑制用。
         _wheeltimer.Enabled = False
         If _bWheelNext Then
@@ -775,18 +775,18 @@ Partial Public Class frmView
         ByVal lParam As Integer) As Integer
 
         ' 64 is LMEM_ZEROINIT, so the buffer starts zeroed.
-        Dim hwndMenu As IntPtr = CType(LocalAlloc(64, 256), IntPtr)
+        Dim bufClassName As IntPtr = LocalAlloc(64, 256)
         Dim sTmp As String = ""
 
         Try
 
-            If 0 <> GetClassName(hWnd, hwndMenu, 255) Then
+            If 0 <> GetClassName(hWnd, bufClassName, 255) Then
 
-                sTmp = Marshal.PtrToStringUni(hwndMenu)
+                sTmp = Marshal.PtrToStringUni(bufClassName)
 
                 ' GetWindow with 4 (GW_OWNER) checks that the window is owned by the form passed
                 ' in lParam.
-                If sTmp.ToString() = "menu_worker" AndAlso GetWindow(hWnd, 4) = lParam Then
+                If sTmp = "menu_worker" AndAlso GetWindow(hWnd, 4) = lParam Then
 
                     ' We're looking for an offscreen entity that's created
                     ' when we call CommandBar.Create and that has the Form 
@@ -809,7 +809,7 @@ Partial Public Class frmView
         Finally
 
             ' Runs on the Return 0 path too, so the buffer is freed on every call.
-            LocalFree(hwndMenu)
+            LocalFree(bufClassName)
 
         End Try
 
