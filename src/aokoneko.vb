@@ -101,7 +101,7 @@ Module aokoneko
         End If
 
         frmCat.SetSettingsObject(settings)
-        frmCat.SetProfileObejct(profile)
+        frmCat.SetProfileObject(profile)
         frmCat.ShowDialog()
     End Sub
 

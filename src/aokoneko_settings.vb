@@ -21,8 +21,8 @@ Public Class aokoneko_settings
 
         Public Function Compare(ByVal x As bookitem, ByVal y As bookitem) As Integer Implements System.Collections.Generic.IComparer(Of bookitem).Compare
 
-            Dim bi1 As bookitem = CType(x, bookitem)
-            Dim bi2 As bookitem = CType(y, bookitem)
+            Dim bi1 As bookitem = x
+            Dim bi2 As bookitem = y
 
             Select Case comparisonmode
 
@@ -371,7 +371,6 @@ Public Class aokoneko_settings
             book.miscsettings.bMyOFD_icon16 = False
             'START:HVGA対策のため
             Dim hdc As Integer = GetDC(0)
-            Const LOGPIXELSX As Integer = 88
             Dim Logical As Integer = GetDeviceCaps(hdc, LOGPIXELSX)
             If Logical <= 96 Then
                 book.miscsettings.bMyOFD_icon16 = True

@@ -193,7 +193,7 @@ Public Class frmCatalog
     Public Sub SetSettingsObject(ByRef obj As aokoneko_settings)
         aokset = obj
     End Sub
-    Public Sub SetProfileObejct(ByRef obj As profile_settings)
+    Public Sub SetProfileObject(ByRef obj As profile_settings)
         profset = obj
     End Sub
 
@@ -457,7 +457,7 @@ Public Class frmCatalog
 
     Private Sub mnuSk_open_resume_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSk_open_resume.Click
         Dim ns As Long
-        Dim CodeDic As System.Text.Encoding
+        Dim encodingFound As System.Text.Encoding
 
         ns = odlbBook.SelectedIndex
         If 0 <= ns And 0 < odlbBook.Items.Count Then
@@ -469,14 +469,14 @@ Public Class frmCatalog
             End If
 
             Dim FormView As New frmView
-            CodeDic = FormView.CheckCode(aokset.bookitem_filename(ns))
+            encodingFound = FormView.CheckCode(aokset.bookitem_filename(ns))
             ' A detection result of Nothing is let through. Code page 51932 and the three Unicode
             ' encodings are refused, and every other detected encoding is opened.
-            If CodeDic IsNot Nothing Then
-                If CodeDic.Equals(System.Text.Encoding.GetEncoding(51932)) Or _
-                        CodeDic.Equals(System.Text.Encoding.UTF7) Or _
-                        CodeDic.Equals(System.Text.Encoding.UTF8) Or _
-                        CodeDic.Equals(System.Text.Encoding.Unicode) Then
+            If encodingFound IsNot Nothing Then
+                If encodingFound.Equals(System.Text.Encoding.GetEncoding(51932)) Or _
+                        encodingFound.Equals(System.Text.Encoding.UTF7) Or _
+                        encodingFound.Equals(System.Text.Encoding.UTF8) Or _
+                        encodingFound.Equals(System.Text.Encoding.Unicode) Then
                     MessageBox.Show("""" & aokset.bookitem_filename(ns) & """" & vbNewLine & vbNewLine _
                         & "指定したファイルの形式がSHIFT-JIS形式ではありません。", "読み込みエラー", _
                         MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
@@ -790,32 +790,29 @@ Public Class frmCatalog
         End If
     End Sub
     Private Sub mnuSk_menu_Popup(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSk_menu.Popup
-        Dim strFontName As List(Of String)
+        Dim strFontList As List(Of String)
         Dim ccInstFont As System.Drawing.Text.InstalledFontCollection
         Dim fonts As System.Drawing.FontFamily()
-        Dim gr As System.Drawing.Graphics
         Dim ff As System.Drawing.FontFamily
         Dim strtemp As String
         Dim mia As MenuItem
         Dim mpsPro(8) As MenuItem
         Dim l As Long
 
-        strFontName = New List(Of String)
-        gr = Me.CreateGraphics
+        strFontList = New List(Of String)
         ccInstFont = New System.Drawing.Text.InstalledFontCollection
         fonts = ccInstFont.Families
-        strFontName.Clear()
+        strFontList.Clear()
         For Each ff In fonts
-            strFontName.Add(ff.Name)
+            strFontList.Add(ff.Name)
         Next
 
         ccInstFont.Dispose()
-        gr.Dispose()
 
         ' The font submenus are rebuilt on every popup, so fonts installed since the last popup
         ' appear. The current font is checked.
         mnuSk_font_name1.MenuItems.Clear()
-        For Each strtemp In strFontName
+        For Each strtemp In strFontList
             mia = New MenuItem
             mia.Text = strtemp
             If strtemp.CompareTo(aokset.Screen.strListFont1) = 0 Then
@@ -836,7 +833,7 @@ Public Class frmCatalog
         Next
 
         mnuSk_font_name2.MenuItems.Clear()
-        For Each strtemp In strFontName
+        For Each strtemp In strFontList
             mia = New MenuItem
             mia.Text = strtemp
             If strtemp.CompareTo(aokset.Screen.strListFont2) = 0 Then
@@ -888,39 +885,39 @@ Public Class frmCatalog
         Next
 
 
-        strFontName.Clear()
+        strFontList.Clear()
     End Sub
     Private Sub mnuSk_font_name1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim strfn As MenuItem
+        Dim item As MenuItem
 
-        strfn = CType(sender, MenuItem)
-        aokset.Screen.strListFont1 = strfn.Text
-        odlbBook.SetFont1Name(strfn.Text)
+        item = CType(sender, MenuItem)
+        aokset.Screen.strListFont1 = item.Text
+        odlbBook.SetFont1Name(item.Text)
         LoadBooklist()
     End Sub
     Private Sub mnuSk_font_size1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim fontSize As MenuItem
+        Dim item As MenuItem
 
-        fontSize = CType(sender, MenuItem)
+        item = CType(sender, MenuItem)
         ' Reads the size back from the menu text, so "12p" gives 12. This depends on the "p"
         ' suffix used when the items are built.
-        aokset.Screen.nListFontSize1 = CSng(fontSize.Text.Replace("p", ""))
+        aokset.Screen.nListFontSize1 = CSng(item.Text.Replace("p", ""))
         odlbBook.SetFont1Size(aokset.Screen.nListFontSize1)
         LoadBooklist()
     End Sub
     Private Sub mnuSk_font_name2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim strfn As MenuItem
+        Dim item As MenuItem
 
-        strfn = CType(sender, MenuItem)
-        aokset.Screen.strListFont2 = strfn.Text
-        odlbBook.SetFont2Name(strfn.Text)
+        item = CType(sender, MenuItem)
+        aokset.Screen.strListFont2 = item.Text
+        odlbBook.SetFont2Name(item.Text)
         LoadBooklist()
     End Sub
     Private Sub mnuSk_font_size2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim fontSize As MenuItem
+        Dim item As MenuItem
 
-        fontSize = CType(sender, MenuItem)
-        aokset.Screen.nListFontSize2 = CSng(fontSize.Text.Replace("p", ""))
+        item = CType(sender, MenuItem)
+        aokset.Screen.nListFontSize2 = CSng(item.Text.Replace("p", ""))
         odlbBook.SetFont2Size(aokset.Screen.nListFontSize2)
         LoadBooklist()
     End Sub

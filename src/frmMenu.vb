@@ -194,76 +194,76 @@ Public Class frmMenu
     ''' </summary>
     Private Sub mnuCx_font_basefont_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         'TAB5 > ベース・フォント
-        Dim i As MenuItem
-        i = CType(sender, MenuItem)
-        Me.aokset.Screen.strBaseFont = i.Text
+        Dim item As MenuItem
+        item = CType(sender, MenuItem)
+        Me.aokset.Screen.strBaseFont = item.Text
         SelectedMenuGroup = frmView_obj.mnuCx_font
         Me.Close()
     End Sub
     Private Sub mnuCx_font_basesize_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         'TAB5 > ベース・サイズ
-        Dim i As MenuItem
-        i = CType(sender, MenuItem)
+        Dim item As MenuItem
+        item = CType(sender, MenuItem)
         ' The "p" suffix added in ShowMenu is stripped before CInt, so "12p" becomes 12. The item
         ' text format and this parse must change together.
-        Me.aokset.Screen.nBaseFontSize = CInt(i.Text.Replace("p", ""))
+        Me.aokset.Screen.nBaseFontSize = CInt(item.Text.Replace("p", ""))
         SelectedMenuGroup = frmView_obj.mnuCx_font
         Me.Close()
     End Sub
     Private Sub mnuCx_font_basegyo_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         'TAB5 > ベース・行間
-        Dim i As MenuItem
-        i = CType(sender, MenuItem)
-        Me.aokset.Screen.gyo_margin = CLng(i.Text.Replace("pixel", ""))
+        Dim item As MenuItem
+        item = CType(sender, MenuItem)
+        Me.aokset.Screen.gyo_margin = CLng(item.Text.Replace("pixel", ""))
         SelectedMenuGroup = frmView_obj.mnuCx_font
         Me.Close()
     End Sub
     Private Sub mnuCx_font_basemoji_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         'TAB5 > ベース・文字間隔
-        Dim i As MenuItem
-        i = CType(sender, MenuItem)
-        Me.aokset.Screen.moji_margin = CLng(i.Text.Replace("pixel", ""))
+        Dim item As MenuItem
+        item = CType(sender, MenuItem)
+        Me.aokset.Screen.moji_margin = CLng(item.Text.Replace("pixel", ""))
         SelectedMenuGroup = frmView_obj.mnuCx_font
         Me.Close()
     End Sub
 
     Private Sub mnuCx_font_rubyfont_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         'TAB5 > ルビ・フォント
-        Dim i As MenuItem
+        Dim item As MenuItem
 
-        i = CType(sender, MenuItem)
+        item = CType(sender, MenuItem)
 
-        Me.aokset.Screen.strRubyFont = i.Text
+        Me.aokset.Screen.strRubyFont = item.Text
         SelectedMenuGroup = frmView_obj.mnuCx_font
         Me.Close()
     End Sub
 
     Private Sub mnuCx_font_rubysize_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         'TAB5 > ルビ・サイズ
-        Dim i As MenuItem
+        Dim item As MenuItem
 
-        i = CType(sender, MenuItem)
-        Me.aokset.Screen.nRubyFontSize = CSng(i.Text.Replace("p", ""))
+        item = CType(sender, MenuItem)
+        Me.aokset.Screen.nRubyFontSize = CSng(item.Text.Replace("p", ""))
         SelectedMenuGroup = frmView_obj.mnuCx_font
         Me.Close()
     End Sub
 
     Private Sub mnuCx_font_rubygyo_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         'TAB5 > ルビ・行間
-        Dim i As MenuItem
+        Dim item As MenuItem
 
-        i = CType(sender, MenuItem)
-        Me.aokset.Screen.rubygyo_margin = CLng(i.Text.Replace("pixel", ""))
+        item = CType(sender, MenuItem)
+        Me.aokset.Screen.rubygyo_margin = CLng(item.Text.Replace("pixel", ""))
         SelectedMenuGroup = frmView_obj.mnuCx_font
         Me.Close()
     End Sub
 
     Private Sub mnuCx_font_margin_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         'TAB5 > マージン
-        Dim i As MenuItem
+        Dim item As MenuItem
 
-        i = CType(sender, MenuItem)
-        Me.aokset.Screen.margin = CLng(i.Text.Replace("pixel", ""))
+        item = CType(sender, MenuItem)
+        Me.aokset.Screen.margin = CLng(item.Text.Replace("pixel", ""))
         SelectedMenuGroup = frmView_obj.mnuCx_font
         Me.Close()
     End Sub
@@ -273,12 +273,12 @@ Public Class frmMenu
     ''' branch, so the form closes with both results left Nothing.
     ''' </summary>
     Private Sub mnuCx_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim i As MenuItem
+        Dim item As MenuItem
         Dim str1 As String
         '全てのメニュー操作はmnuCx_clickへルーティング
 
-        i = CType(sender, MenuItem)
-        str1 = i.Text
+        item = CType(sender, MenuItem)
+        str1 = item.Text
         ' Each branch returns the matching item of frmView_obj, not this form's item. frmView_obj
         ' must be set, or the first matching branch throws.
         If str1 = mnuCx_fullscreen.Text Then
@@ -371,7 +371,7 @@ Public Class frmMenu
     ''' mnu_cancel also receives mnuCx_Click from the timer wiring. Both handlers close the form,
     ''' and the item's text matches no branch, so the results stay Nothing.
     ''' </summary>
-    Private Sub MenuItem13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu_cancel.Click
+    Private Sub mnu_cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu_cancel.Click
         Me.Close()
     End Sub
 

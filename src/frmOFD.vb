@@ -133,7 +133,7 @@ Public Class frmOFD
 
     End Sub
 
-    Private Sub frmOFG_Load(ByVal sender As Object, _
+    Private Sub frmOFD_Load(ByVal sender As Object, _
                                 ByVal e As System.EventArgs) Handles Me.Load
         ' The result stays Cancel unless OK passes its checks.
         Result = Windows.Forms.DialogResult.Cancel
@@ -173,10 +173,7 @@ Public Class frmOFD
             InitialDirectory = InitialDirectory & lvi.Text
             ' This flips the check of the tapped folder, so the tap enters the folder without also
             ' leaving its tick changed.
-            Dim lvi2 = lvFile.FocusedItem
-            If lvi2 IsNot Nothing Then
-                lvi2.Checked = Not lvi2.Checked
-            End If
+            lvi.Checked = Not lvi.Checked
             ' The reload is left to a timer tick so the list is not cleared inside its own
             ' ItemActivate handler; this BeginUpdate is matched by the EndUpdate in the timer's tick.
             lvFile.BeginUpdate()
@@ -203,7 +200,7 @@ Public Class frmOFD
         lvFile.EndUpdate()
     End Sub
 
-    Private Sub mnuOfg_up_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOfd_up.Click
+    Private Sub mnuOfd_up_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOfd_up.Click
         ' Up stops at a one-character path (the root).
         If 1 < InitialDirectory.Length Then
             InitialDirectory = System.IO.Path.GetDirectoryName(InitialDirectory)

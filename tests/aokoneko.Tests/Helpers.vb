@@ -92,7 +92,7 @@ Module Helpers
         If profset Is Nothing Then profset = NewProfile()
         Dim f As New frmCatalog
         f.SetSettingsObject(aokset)
-        f.SetProfileObejct(profset)
+        f.SetProfileObject(profset)
         f.Show()
         Application.DoEvents()
         Return f
