@@ -306,76 +306,76 @@ Restart:
         End Property
         Public Function GetCommandObject(ByVal unidentified As String) As abstractCommand
             Dim aCommand As abstractCommand = Nothing
-            Dim aparam As String = ""
+            Dim commandName As String = ""
             Dim paramList As List(Of String) = Nothing
 
-            paramList = extractParameters(unidentified, aparam)
+            paramList = extractParameters(unidentified, commandName)
 
             ' Command names are matched case-insensitively, after surrounding spaces are trimmed
             ' and tabs and line breaks are removed.
-            aparam = aparam.ToLower.Trim(" 　".ToCharArray())
-            aparam = aparam.Replace(vbTab, "").Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, "")
+            commandName = commandName.ToLower.Trim(" 　".ToCharArray())
+            commandName = commandName.Replace(vbTab, "").Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, "")
 
-            Select Case aparam
-                Case "run"
+            Select Case commandName
+                Case CMD_RUN
                     aCommand = getCommand_run(paramList, unidentified)
-                Case "runsync"
+                Case CMD_RUNSYNC
                     aCommand = getCommand_runsync(paramList, unidentified)
-                Case "removebook"
+                Case CMD_REMOVEBOOK
                     aCommand = getCommand_removebook(paramList, unidentified)
-                Case "removebookat"
+                Case CMD_REMOVEBOOKAT
                     aCommand = getCommand_removebookat(paramList, unidentified)
-                Case "removeallbook"
+                Case CMD_REMOVEALLBOOK
                     aCommand = getCommand_removeallbook(paramList, unidentified)
-                Case "removenofilebook"
+                Case CMD_REMOVENOFILEBOOK
                     aCommand = getCommand_removenofilebook(paramList, unidentified)
-                Case "deletebook"
+                Case CMD_DELETEBOOK
                     aCommand = getCommand_deletebook(paramList, unidentified)
-                Case "deletebookat"
+                Case CMD_DELETEBOOKAT
                     aCommand = getCommand_deletebookat(paramList, unidentified)
-                Case "deleteallbook"
+                Case CMD_DELETEALLBOOK
                     aCommand = getCommand_deleteallbook(paramList, unidentified)
-                Case "addbookfile"
+                Case CMD_ADDBOOKFILE
                     aCommand = getCommand_addbookfile(paramList, unidentified)
-                Case "addbooksubfolder"
+                Case CMD_ADDBOOKSUBFOLDER
                     aCommand = getCommand_addbooksubfolder(paramList, unidentified)
-                Case "addnewbookfile"
+                Case CMD_ADDNEWBOOKFILE
                     aCommand = getCommand_addnewbookfile(paramList, unidentified)
-                Case "addnewbooksubfolder"
+                Case CMD_ADDNEWBOOKSUBFOLDER
                     aCommand = getCommand_addnewbooksubfolder(paramList, unidentified)
-                Case "sortbook"
+                Case CMD_SORTBOOK
                     aCommand = getCommand_sortbook(paramList, unidentified)
-                Case "konekoscriptfile"
+                Case CMD_KONEKOSCRIPTFILE
                     aCommand = getCommand_konekoscriptfile(paramList, unidentified)
-                Case "openbook"
+                Case CMD_OPENBOOK
                     aCommand = getCommand_openbook(paramList, unidentified)
-                Case "openbookat"
+                Case CMD_OPENBOOKAT
                     aCommand = getCommand_openbookat(paramList, unidentified)
-                Case "resetbookmark"
+                Case CMD_RESETBOOKMARK
                     aCommand = getCommand_resetbookmark(paramList, unidentified)
-                Case "resetbookmarkat"
+                Case CMD_RESETBOOKMARKAT
                     aCommand = getCommand_resetbookmarkat(paramList, unidentified)
-                Case "resetallbookmark"
+                Case CMD_RESETALLBOOKMARK
                     aCommand = getCommand_resetallbookmark(paramList, unidentified)
-                Case "selectbook"
+                Case CMD_SELECTBOOK
                     aCommand = getCommand_selectbook(paramList, unidentified)
-                Case "selectbookat"
+                Case CMD_SELECTBOOKAT
                     aCommand = getCommand_selectbookat(paramList, unidentified)
-                Case "message"
+                Case CMD_MESSAGE
                     aCommand = getCommand_message(paramList, unidentified)
-                Case "question"
+                Case CMD_QUESTION
                     aCommand = getCommand_question(paramList, unidentified)
-                Case "status"
+                Case CMD_STATUS
                     aCommand = getCommand_status(paramList, unidentified)
-                Case "statusoff"
+                Case CMD_STATUSOFF
                     aCommand = getCommand_statusoff(paramList, unidentified)
-                Case "endscript"
+                Case CMD_ENDSCRIPT
                     aCommand = getCommand_endscript(paramList, unidentified)
-                Case "restartscript"
+                Case CMD_RESTARTSCRIPT
                     aCommand = getCommand_restartscript(paramList, unidentified)
-                Case "drawscreen"
+                Case CMD_DRAWSCREEN
                     aCommand = getCommand_drawscreen(paramList, unidentified)
-                Case "endapplication"
+                Case CMD_ENDAPPLICATION
                     aCommand = getCommand_endapplication(paramList, unidentified)
                 Case "#"
                     aCommand = getCommand_comment()
@@ -413,7 +413,7 @@ Restart:
             Dim isapostrophe As Boolean = False
             Dim bracketnumber As Integer = 0
 
-            Dim even As New System.Text.StringBuilder
+            Dim paramText As New System.Text.StringBuilder
 
             ' Leading and trailing half- and full-width spaces, and every line-break character,
             ' are removed before parsing.
@@ -440,11 +440,10 @@ Restart:
             End If
 
             i += 1
-            Dim paramsp As Integer = i
             isquote = False
             isapostrophe = False
             bracketnumber = 0
-            even.Length = 0
+            paramText.Length = 0
             ' The loop variable carries on from the separator search. It is also advanced inside
             ' the body to skip the second character of a doubled quote.
             For i = i To unidentified.Length - 1
@@ -465,7 +464,7 @@ Restart:
                         If (i + 1) >= unidentified.Length Then
                             isquote = False
                         ElseIf unidentified.Chars(i + 1) = """" Then
-                            even.Append(unidentified.Chars(i))
+                            paramText.Append(unidentified.Chars(i))
                             i += 1
                         Else
                             isquote = False
@@ -476,19 +475,19 @@ Restart:
                         If (i + 1) >= unidentified.Length Then
                             isapostrophe = False
                         ElseIf unidentified.Chars(i + 1) = "'" Then
-                            even.Append(unidentified.Chars(i))
+                            paramText.Append(unidentified.Chars(i))
                             i += 1
                         Else
                             isapostrophe = False
                         End If
                     ElseIf (unidentified.Chars(i) = ",") And (Not isquote) And (Not isapostrophe) Then
-                        paramList.Add(even.ToString.Trim(" 　".ToCharArray()))
-                        even.Length = 0
+                        paramList.Add(paramText.ToString.Trim(" 　".ToCharArray()))
+                        paramText.Length = 0
                     Else
-                        even.Append(unidentified.Chars(i))
+                        paramText.Append(unidentified.Chars(i))
                     End If
                 Else
-                    even.Append(unidentified.Chars(i))
+                    paramText.Append(unidentified.Chars(i))
                 End If
                 If unidentified.Chars(i) = "}" Then
                     bracketnumber -= 1
@@ -498,8 +497,8 @@ Restart:
             ' A last parameter is added only if at least one character was collected. A line
             ' ending in a comma therefore gets no empty trailing parameter. Likewise a, "" yields
             ' two parameters, while a,"" yields one.
-            If 0 < even.Length Then
-                paramList.Add(even.ToString.Trim(" 　".ToCharArray()))
+            If 0 < paramText.Length Then
+                paramList.Add(paramText.ToString.Trim(" 　".ToCharArray()))
             End If
 
             Return paramList
@@ -525,7 +524,7 @@ Restart:
                 aCommand.ExecPathName = paramList(0)
                 aCommand.Param = paramList(1)
             Else
-                ThrowParameterError("run", 2, unidentified)
+                ThrowParameterError(CMD_RUN, 2, unidentified)
             End If
 
             Return aCommand
@@ -538,7 +537,7 @@ Restart:
                 aCommand.ExecPathName = paramList(0)
                 aCommand.Param = paramList(1)
             Else
-                ThrowParameterError("runsync", 2, unidentified)
+                ThrowParameterError(CMD_RUNSYNC, 2, unidentified)
             End If
 
             Return aCommand
@@ -551,7 +550,7 @@ Restart:
                 aCommand = New Command_removebook
                 aCommand.FilePathName = paramList(0)
             Else
-                ThrowParameterError("removebook", 1, unidentified)
+                ThrowParameterError(CMD_REMOVEBOOK, 1, unidentified)
             End If
 
             Return aCommand
@@ -565,7 +564,7 @@ Restart:
                 ' analysis error, not as a wrong parameter count.
                 aCommand.ItemAt = Integer.Parse(paramList(0))
             Else
-                ThrowParameterError("removebookat", 1, unidentified)
+                ThrowParameterError(CMD_REMOVEBOOKAT, 1, unidentified)
             End If
 
             Return aCommand
@@ -576,7 +575,7 @@ Restart:
             If paramList.Count = 0 Then
                 aCommand = New Command_removeallbook
             Else
-                ThrowParameterError("removeallbook", 0, unidentified)
+                ThrowParameterError(CMD_REMOVEALLBOOK, 0, unidentified)
             End If
 
             Return aCommand
@@ -587,7 +586,7 @@ Restart:
             If paramList.Count = 0 Then
                 aCommand = New Command_removenofilebook
             Else
-                ThrowParameterError("removenofilebook", 0, unidentified)
+                ThrowParameterError(CMD_REMOVENOFILEBOOK, 0, unidentified)
             End If
 
             Return aCommand
@@ -595,13 +594,12 @@ Restart:
 
         Private Function getCommand_deletebook(ByRef paramList As List(Of String), ByVal unidentified As String) As abstractCommand
             Dim aCommand As Command_deletebook = Nothing
-            aCommand = New Command_deletebook
 
             If paramList.Count = 1 Then
                 aCommand = New Command_deletebook
                 aCommand.FilePathName = paramList(0)
             Else
-                ThrowParameterError("deletebook", 1, unidentified)
+                ThrowParameterError(CMD_DELETEBOOK, 1, unidentified)
             End If
 
             Return aCommand
@@ -613,19 +611,18 @@ Restart:
                 aCommand = New Command_deletebookat
                 aCommand.ItemAt = Integer.Parse(paramList(0))
             Else
-                ThrowParameterError("deletebookat", 1, unidentified)
+                ThrowParameterError(CMD_DELETEBOOKAT, 1, unidentified)
             End If
 
             Return aCommand
         End Function
         Private Function getCommand_deleteallbook(ByRef paramList As List(Of String), ByVal unidentified As String) As abstractCommand
             Dim aCommand As Command_deleteallbook = Nothing
-            aCommand = New Command_deleteallbook
 
             If paramList.Count = 0 Then
                 aCommand = New Command_deleteallbook
             Else
-                ThrowParameterError("deleteallbook", 0, unidentified)
+                ThrowParameterError(CMD_DELETEALLBOOK, 0, unidentified)
             End If
 
             Return aCommand
@@ -639,7 +636,7 @@ Restart:
                 aCommand.FilePathName = paramList(0)
                 aCommand.NameFlag = paramList(1)
             Else
-                ThrowParameterError("addbookfile", 2, unidentified)
+                ThrowParameterError(CMD_ADDBOOKFILE, 2, unidentified)
             End If
 
             Return aCommand
@@ -653,7 +650,7 @@ Restart:
                 aCommand.FileSelector = paramList(1)
                 aCommand.NameFlag = paramList(2)
             Else
-                ThrowParameterError("addbooksubfolder", 3, unidentified)
+                ThrowParameterError(CMD_ADDBOOKSUBFOLDER, 3, unidentified)
             End If
 
             Return aCommand
@@ -666,7 +663,7 @@ Restart:
                 aCommand.FilePathName = paramList(0)
                 aCommand.NameFlag = paramList(1)
             Else
-                ThrowParameterError("addnewbookfile", 2, unidentified)
+                ThrowParameterError(CMD_ADDNEWBOOKFILE, 2, unidentified)
             End If
 
             Return aCommand
@@ -680,7 +677,7 @@ Restart:
                 aCommand.FileSelector = paramList(1)
                 aCommand.NameFlag = paramList(2)
             Else
-                ThrowParameterError("addnewbooksubfolder", 3, unidentified)
+                ThrowParameterError(CMD_ADDNEWBOOKSUBFOLDER, 3, unidentified)
             End If
 
             Return aCommand
@@ -692,7 +689,7 @@ Restart:
                 aCommand = New Command_sortbook
                 aCommand.SortFlag = paramList(0)
             Else
-                ThrowParameterError("sortbook", 1, unidentified)
+                ThrowParameterError(CMD_SORTBOOK, 1, unidentified)
             End If
 
             Return aCommand
@@ -705,7 +702,7 @@ Restart:
                 aCommand = New Command_konekoscriptfile
                 aCommand.MoveFlag = paramList(0)
             Else
-                ThrowParameterError("konekoscriptfile", 1, unidentified)
+                ThrowParameterError(CMD_KONEKOSCRIPTFILE, 1, unidentified)
             End If
 
             Return aCommand
@@ -717,7 +714,7 @@ Restart:
                 aCommand = New Command_openbook
                 aCommand.FilePathName = paramList(0)
             Else
-                ThrowParameterError("openbook", 1, unidentified)
+                ThrowParameterError(CMD_OPENBOOK, 1, unidentified)
             End If
 
             Return aCommand
@@ -729,7 +726,7 @@ Restart:
                 aCommand = New Command_openbookat
                 aCommand.ItemAt = Integer.Parse(paramList(0))
             Else
-                ThrowParameterError("openbookat", 1, unidentified)
+                ThrowParameterError(CMD_OPENBOOKAT, 1, unidentified)
             End If
 
             Return aCommand
@@ -742,7 +739,7 @@ Restart:
                 aCommand = New Command_resetbookmark
                 aCommand.FilePathName = paramList(0)
             Else
-                ThrowParameterError("resetbookmark", 1, unidentified)
+                ThrowParameterError(CMD_RESETBOOKMARK, 1, unidentified)
             End If
 
             Return aCommand
@@ -754,7 +751,7 @@ Restart:
                 aCommand = New Command_resetbookmarkat
                 aCommand.ItemAt = Integer.Parse(paramList(0))
             Else
-                ThrowParameterError("resetbookmarkat", 1, unidentified)
+                ThrowParameterError(CMD_RESETBOOKMARKAT, 1, unidentified)
             End If
 
             Return aCommand
@@ -765,7 +762,7 @@ Restart:
             If paramList.Count = 0 Then
                 aCommand = New Command_resetallbookmark
             Else
-                ThrowParameterError("resetallbookmark", 0, unidentified)
+                ThrowParameterError(CMD_RESETALLBOOKMARK, 0, unidentified)
             End If
 
             Return aCommand
@@ -778,7 +775,7 @@ Restart:
                 aCommand = New Command_selectbook
                 aCommand.FilePathName = paramList(0)
             Else
-                ThrowParameterError("selectbook", 1, unidentified)
+                ThrowParameterError(CMD_SELECTBOOK, 1, unidentified)
             End If
 
             Return aCommand
@@ -790,7 +787,7 @@ Restart:
                 aCommand = New Command_selectbookat
                 aCommand.ItemAt = Integer.Parse(paramList(0))
             Else
-                ThrowParameterError("selectbookat", 1, unidentified)
+                ThrowParameterError(CMD_SELECTBOOKAT, 1, unidentified)
             End If
 
             Return aCommand
@@ -803,7 +800,7 @@ Restart:
                 aCommand = New Command_message
                 aCommand.Message = paramList(0)
             Else
-                ThrowParameterError("message", 1, unidentified)
+                ThrowParameterError(CMD_MESSAGE, 1, unidentified)
             End If
 
             Return aCommand
@@ -837,7 +834,7 @@ Restart:
                 aCommand.NoBlock.Log = _log
                 aCommand.NoBlock.CommandList.AddRange(aCommand.BuildCommandList(paramList(2).Trim("{}".ToCharArray())))
             Else
-                ThrowParameterError("question", 3, unidentified)
+                ThrowParameterError(CMD_QUESTION, 3, unidentified)
             End If
 
             Return aCommand
@@ -849,7 +846,7 @@ Restart:
                 aCommand = New Command_status
                 aCommand.Message = paramList(0)
             Else
-                ThrowParameterError("status", 1, unidentified)
+                ThrowParameterError(CMD_STATUS, 1, unidentified)
             End If
 
             Return aCommand
@@ -860,7 +857,7 @@ Restart:
             If paramList.Count = 0 Then
                 aCommand = New Command_statusoff
             Else
-                ThrowParameterError("statusoff", 0, unidentified)
+                ThrowParameterError(CMD_STATUSOFF, 0, unidentified)
             End If
 
             Return aCommand
@@ -872,7 +869,7 @@ Restart:
             If paramList.Count = 0 Then
                 aCommand = New Command_endscript
             Else
-                ThrowParameterError("endscript", 0, unidentified)
+                ThrowParameterError(CMD_ENDSCRIPT, 0, unidentified)
             End If
 
             Return aCommand
@@ -883,7 +880,7 @@ Restart:
             If paramList.Count = 0 Then
                 aCommand = New Command_restartscript
             Else
-                ThrowParameterError("restartscript", 0, unidentified)
+                ThrowParameterError(CMD_RESTARTSCRIPT, 0, unidentified)
             End If
 
             Return aCommand
@@ -894,7 +891,7 @@ Restart:
             If paramList.Count = 0 Then
                 aCommand = New Command_drawscreen
             Else
-                ThrowParameterError("drawscreen", 0, unidentified)
+                ThrowParameterError(CMD_DRAWSCREEN, 0, unidentified)
             End If
 
             Return aCommand
@@ -905,18 +902,14 @@ Restart:
             If paramList.Count = 0 Then
                 aCommand = New Command_endapplication
             Else
-                ThrowParameterError("endapplication", 0, unidentified)
+                ThrowParameterError(CMD_ENDAPPLICATION, 0, unidentified)
             End If
 
             Return aCommand
         End Function
 
         Private Function getCommand_comment() As abstractCommand
-            Dim aCommand As abstractCommand = Nothing
-
-            aCommand = New Command_comment
-
-            Return aCommand
+            Return New Command_comment
         End Function
 
     End Class
@@ -1815,21 +1808,21 @@ restartMovingKonekoBottom:
             End Set
         End Property
         Public Overrides Function Execute() As Boolean
-            Dim resetflag As Boolean = False
+            Dim selectflag As Boolean = False
             For i As Integer = 0 To _aokset.Booklists.Count - 1
                 Dim fname As String
                 fname = _aokset.Booklists(i).strBookFileName
                 ' Same Like comparison without lowercasing, and only the first match is selected.
                 If fname Like _filePathName Then
                     _frmCatalog.SelectBook(i)
-                    resetflag = True
+                    selectflag = True
                     Exit For
                 End If
             Next
-            If resetflag = False Then
+            If selectflag = False Then
                 _log.Write(String.Format("! Error: {0} 本棚に指定されたファイル({1})は存在しません", "resetbookmark", _filePathName))
             End If
-            Return resetflag
+            Return selectflag
         End Function
     End Class
     Private Class Command_selectbookat
@@ -1885,7 +1878,7 @@ restartMovingKonekoBottom:
     Private Class Command_question
         Inherits abstractCommand
         Private _message As String
-        Private _commadnblock_yes As New Command_block
+        Private _commandblock_yes As New Command_block
         Private _commandblock_no As New Command_block
 
         Public Property Message() As String
@@ -1898,7 +1891,7 @@ restartMovingKonekoBottom:
         End Property
         Public ReadOnly Property YesBlock() As Command_block
             Get
-                Return _commadnblock_yes
+                Return _commandblock_yes
             End Get
         End Property
         Public ReadOnly Property NoBlock() As Command_block
@@ -1912,7 +1905,7 @@ restartMovingKonekoBottom:
                     ' endscript, restartscript or endapplication inside a block throws through
                     ' here and through the block up to Exec, so it acts on the whole script, not
                     ' just the block.
-                    Return _commadnblock_yes.Execute()
+                    Return _commandblock_yes.Execute()
                 Else
                     Return _commandblock_no.Execute()
                 End If
