@@ -90,7 +90,7 @@ Public Class frmCatalog
         Dim bookitem As OwnerDrawnListBox.bookItem
         Dim m As Long
         Dim ns As Long = -1
-        Dim strLastRead, strLastReadTitle As String
+        Dim strLastReadTitle As String
         Dim strScriptMark As String
 
         If aokset.Screen.bListCompact = False Then

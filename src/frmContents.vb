@@ -125,7 +125,7 @@ Public Class frmContents
                     lbl.Visible = True
                 Else
                     'ファイルが見つかった場合
-                    Dim bmp As Bitmap
+                    Dim bmp As Bitmap = Nothing
                     Try
                         bmp = New Bitmap(strPath & strFileNameList.Item(nSelTab - 1))
 
