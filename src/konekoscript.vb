@@ -1913,8 +1913,6 @@ restartMovingKonekoBottom:
                 _log.Write(String.Format("! Error: {0} 表示するメッセージが指定されていません", "question"))
                 Return False
             End If
-
-            Return True
         End Function
     End Class
 
